@@ -1350,7 +1350,7 @@ Public Class projectTifdialog
 
 
             ' //解凍処理を行う（上書きする）
-            Using zipFolder As ZipFile = ZipFile.Read(path, System.Text.Encoding.GetEncoding("shift_jis"))
+            Using zipFolder As ZipFile = ZipFile.Read(path, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                 zipFolder.ExtractExistingFile = ExtractExistingFileAction.OverwriteSilently
 
                 Try
@@ -2222,7 +2222,7 @@ Public Class projectTifdialog
 
                 uzippathes.Add(GettargetDirectory)
 
-                Using zipFolder As ZipFile = ZipFile.Read(path, System.Text.Encoding.GetEncoding("shift_jis"))
+                Using zipFolder As ZipFile = ZipFile.Read(path, New ReadOptions With {.Encoding = System.Text.Encoding.GetEncoding("shift_jis")})
                     zipFolder.ExtractExistingFile = ExtractExistingFileAction.OverwriteSilently
 
                     Try
