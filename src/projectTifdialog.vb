@@ -74,8 +74,8 @@ Public Class projectTifdialog
                 ' 7000; for example "5339abc.zip" gives 5339 and is accepted. A name shorter than
                 ' four characters makes Substring throw, which shows the error and drops the whole
                 ' selection. Other names are skipped without a message unless none pass.
-                z = s(strlength).Substring(0, 4)
                 Try
+                    z = s(strlength).Substring(0, 4)
 
                     If Integer.TryParse(z, OutName) Then
 
@@ -231,6 +231,13 @@ Public Class projectTifdialog
     End Sub
     Private Sub cnclButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cnclButton.Click
         Me.Close()
+    End Sub
+    ''' <summary>
+    ''' Mono では無効 (Enabled = False) のフォームは閉じないため、有効にしてから閉じる。
+    ''' </summary>
+    Public Shadows Sub Close()
+        Me.Enabled = True
+        MyBase.Close()
     End Sub
     Private Sub hlpButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles hlpButton.Click
         Dim denshiHelp As New denshiHelp
