@@ -41,7 +41,9 @@ Friend Class Session
                           Dim node = tree.Nodes(0)
                           Do Until realPath(node) = folder
                               node.Expand()
-                              node = node.Nodes.Cast(Of TreeNode).Where(Function(c) realPath(c) <> "" AndAlso (folder & "/").StartsWith(realPath(c).TrimEnd("/"c) & "/")).OrderBy(Function(c) realPath(c).Length).Last
+                              node = node.Nodes.Cast(Of TreeNode).
+                                  Where(Function(c) realPath(c) = "MyComputer://" OrElse (folder & "/").StartsWith(realPath(c).TrimEnd("/"c) & "/")).
+                                  OrderBy(Function(c) If(realPath(c) = "MyComputer://", 0, realPath(c).Length)).Last
                           Loop
                           tree.SelectedNode = node
                           Click(f, "OK")
@@ -58,7 +60,7 @@ Friend Class Session
     ''' </summary>
     Public Function Run() As ArcMap.ArcMapApplication
         ' 展開先 (Environ("temp")) はテストごとに別のフォルダ
-        Environment.SetEnvironmentVariable("TEMP", Sheets.NewFolder("temp"))
+        Environment.SetEnvironmentVariable("temp", Sheets.NewFolder("temp"))
         Using timer As New Timer With {.Interval = 100}
             AddHandler timer.Tick, AddressOf Tick
             timer.Start()
@@ -82,20 +84,31 @@ Friend Class Session
             top.DialogResult = If(buttons = MessageBoxButtons.YesNo, Answer, DialogResult.OK)
         ElseIf steps.Count > 0 AndAlso steps.Peek().Key.Invoke(top) Then
             idle = 0
-            steps.Dequeue().Value.Invoke(top)
+            ' タイマーの Tick の中で開いたモーダルのフォームには Tick が来ないので、手順はメッセージ ループから実行する
+            Dim action = steps.Dequeue().Value
+            top.BeginInvoke(New Action(
+                Sub()
+                    Try
+                        action(top)
+                    Catch ex As Exception
+                        stuck = ex.ToString
+                        top.Enabled = True
+                        top.Close()
+                    End Try
+                End Sub))
         ElseIf idle > 300 Then
             stuck = "応答のないフォーム: " & top.Text & " (メッセージ: " & String.Join(" / ", Messages) & ")"
+            top.Enabled = True
             top.Close()
         End If
     End Sub
 
-    Public Shared Sub Click(form As Control, text As String)
-        Find(Of Button)(form, Function(b) b.Text = text).PerformClick()
+    ''' <summary>
+    ''' 名前か表示の文字がそれのボタンを押す。
+    ''' </summary>
+    Public Shared Sub Click(form As Control, nameOrText As String)
+        All(form).OfType(Of Button).First(Function(b) b.Name = nameOrText OrElse b.Text = nameOrText).PerformClick()
     End Sub
-
-    Public Shared Function Find(Of T As Control)(form As Control, Optional match As Func(Of T, Boolean) = Nothing) As T
-        Return All(form).OfType(Of T).First(Function(c) match Is Nothing OrElse match(c))
-    End Function
 
     Public Shared Function Find(form As Control, name As String) As Control
         Return form.Controls.Find(name, True)(0)
