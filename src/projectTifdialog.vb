@@ -769,11 +769,8 @@ Public Class projectTifdialog
     Private Sub CreateRasterCatalog(ByVal CatalogFileName As String, ByVal pRW As IWorkspace)
 
         ''//スキーマを Existing File geodatabase.gdb\I25K_denshichizu として作成
-        Dim FactoryType As System.Type
-        FactoryType = System.Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-
         Dim pWorkspaceFactory As IWorkspaceFactory
-        pWorkspaceFactory = Activator.CreateInstance(FactoryType)
+        pWorkspaceFactory = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
 
         Dim Rastname As String = CatalogFileName
         Dim pSpatialRefFact As SpatialReferenceEnvironment
