@@ -1599,10 +1599,8 @@ Public Class projectTifdialog
         Dim pRasterLayer, pRasterLayer2 As IRasterLayer
         pRasterLayer = New RasterLayer
 
-        ' Lower-casing does not stop the lookup, since Windows file names ignore case.
         Dim KanriFile As String = "KANRI2KN.CSV"
         Dim KanriOut As String = Me.InputData.Text & "\" & KanriFile
-        KanriOut = KanriOut.ToLower
 
         '解凍先のフォルダ
         Dim ExfileName As String = uzippathes.Item(0)
@@ -2029,11 +2027,13 @@ Public Class projectTifdialog
                 s = s + 1
 
             ElseIf SelectCount > 1 Then
-                For i = 0 To InIndex.SelectedItems.Count - 1
+                ' Mono では項目を除いても後ろの選択の位置がずれないため、選択した項目を先に取り出し、
+                ' 選択を外してから移す。
+                Dim SelectedNo() As String = InIndex.SelectedItems.Cast(Of String).ToArray
+                InIndex.ClearSelected()
+                For i = 0 To SelectedNo.Length - 1
 
-                    ' Removing an item also drops it from SelectedItems, so index 0 always names
-                    ' the next selected item.
-                    Dim Indexs_No As String = CType(InIndex.SelectedItems(0), String)
+                    Dim Indexs_No As String = SelectedNo(i)
                     OutIndex.Items.Add(Indexs_No)
                     OutIndex.Items.Item(s) = Indexs_No
                     InIndex.Items.Remove(Indexs_No)
@@ -2083,11 +2083,12 @@ Public Class projectTifdialog
                 s = s + 1
 
             ElseIf OutIndex.SelectedItems.Count > 1 Then
-                For i = 0 To OutIndex.SelectedItems.Count - 1
+                ' 同じく、選択した項目を先に取り出し、選択を外してから移す。
+                Dim SelectedNo() As String = OutIndex.SelectedItems.Cast(Of String).ToArray
+                OutIndex.ClearSelected()
+                For i = 0 To SelectedNo.Length - 1
 
-                    ' The same rule applies: after each removal, index 0 is the next selected
-                    ' item.
-                    Dim Indexs_No As String = CType(OutIndex.SelectedItems(0), String)
+                    Dim Indexs_No As String = SelectedNo(i)
                     InIndex.Items.Add(Indexs_No)
                     OutIndex.Items.Remove(Indexs_No)
                     s = s + 1
