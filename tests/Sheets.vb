@@ -63,12 +63,30 @@ Friend Module Sheets
         Dim content = NewFolder(id)
         SheetImage(content, id, extension, withWorldFile)
         File.WriteAllLines(Path.Combine(content, id & ".csv"), {"header", ManagementRow(id)})
-        Dim archive = Path.Combine(folder, id & ".zip")
+        Return Archive(content, Path.Combine(folder, id & ".zip"))
+    End Function
+
+    ''' <summary>
+    ''' DVD のフォルダ: KANRI2KN.CSV (見出しと ids の行)、DATA\&lt;id&gt;.zip (archived の図郭、&lt;id&gt;/ に画像とワールド ファイル)。
+    ''' </summary>
+    Public Function DvdFolder(ids As String(), archived As String()) As String
+        Dim dvd = NewFolder("dvd")
+        File.WriteAllLines(Path.Combine(dvd, "KANRI2KN.CSV"), {"header"}.Concat(ids.Select(AddressOf ManagementRow)))
+        Directory.CreateDirectory(Path.Combine(dvd, "DATA"))
+        For Each id In archived
+            Dim content = NewFolder(id)
+            SheetImage(content, id, ".tif")
+            Archive(content, Path.Combine(dvd, "DATA", id & ".zip"))
+        Next
+        Return dvd
+    End Function
+
+    Private Function Archive(content As String, file As String) As String
         Using zip As New ZipFile
-            zip.AddDirectory(content, id)
-            zip.Save(archive)
+            zip.AddDirectory(content, Path.GetFileName(content))
+            zip.Save(file)
         End Using
-        Return archive
+        Return file
     End Function
 
     ''' <summary>
