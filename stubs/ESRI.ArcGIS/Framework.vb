@@ -179,8 +179,13 @@ Namespace CatalogUI
         Implements IGxDialog, IGxObjectFilterCollection
         Public Property Title As String Implements IGxDialog.Title
         Public Property AllowMultiSelect As Boolean Implements IGxDialog.AllowMultiSelect
+        ''' <summary>
+        ''' フォルダとファイル ジオデータベース (これもフォルダ) のフィルタ。フォルダ選択ダイアログはフォルダだけを示す。
+        ''' </summary>
+        Friend ReadOnly Filters As New List(Of IGxObjectFilter)
 
         Public Sub AddFilter(filter As IGxObjectFilter, defaultFilter As Boolean) Implements IGxObjectFilterCollection.AddFilter
+            Filters.Add(filter)
         End Sub
 
         ''' <summary>
