@@ -6,16 +6,17 @@ Public Class GeodatabaseTests
     Private ReadOnly input As String = Sheets.NewFolder()
     Private ReadOnly geodatabase As String = Sheets.NewFolder("x.gdb")
 
+    ''' <summary>
+    ''' オンライン版のタブで ZIP ファイルを選び、出力先をジオデータベースにして OK を押す。
+    ''' </summary>
     Private Function ConvertOnline(catalog As Boolean, ParamArray archives As String()) As Session
-        Dim ui = New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
+        Return New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
             OnFileDialog(archives).
             OnDialog(Sub(dialog)
                          Session.Find(dialog, "OutputWS").Text = geodatabase
                          CType(Session.Find(dialog, "catalogchecbox"), CheckBox).Checked = catalog
                          Session.Click(dialog, "OKButton")
                      End Sub)
-        ui.Run()
-        Return ui
     End Function
 
     ''' <summary>
@@ -33,6 +34,7 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub OnlineSheetsGoIntoANewGeodatabaseAndItsCatalog()
         Dim ui = ConvertOnline(True, Sheets.OnlineArchive(input, "533946", ".tif"), Sheets.OnlineArchive(input, "533947", ".jpg"))
+        ui.Run()
         Assert.Equal({"変換が終了しました。"}, ui.Messages)
         AssertLoaded(geodatabase, "533946", "533947")
     End Sub
@@ -40,19 +42,13 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub RefusesACatalogInAGeodatabaseThatIsNotNew()
         Dim archive = Sheets.OnlineArchive(input, "533946", ".tif")
-        ConvertOnline(True, archive)
+        ConvertOnline(True, archive).Run()
         Dim cleared As String = Nothing
-        Dim ui = New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
-            OnFileDialog(archive).
-            OnDialog(Sub(dialog)
-                         Session.Find(dialog, "OutputWS").Text = geodatabase
-                         CType(Session.Find(dialog, "catalogchecbox"), CheckBox).Checked = True
-                         Session.Click(dialog, "OKButton")
-                     End Sub).
-            OnDialog(Sub(dialog)
-                         cleared = Session.Find(dialog, "OutputWS").Text
-                         Session.Click(dialog, "キャンセル")
-                     End Sub)
+        Dim ui = ConvertOnline(True, archive).OnDialog(
+            Sub(dialog)
+                cleared = Session.Find(dialog, "OutputWS").Text
+                Session.Click(dialog, "キャンセル")
+            End Sub)
         ui.Run()
         Assert.Equal({"新規ファイル ジオデータベースを選択してください。"}, ui.Messages)
         Assert.Equal("", cleared)
@@ -62,8 +58,8 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub WithoutTheCatalogASecondRunAddsASuffix()
         Dim archive = Sheets.OnlineArchive(input, "533946", ".tif")
-        ConvertOnline(False, archive)
-        ConvertOnline(False, archive)
+        ConvertOnline(False, archive).Run()
+        ConvertOnline(False, archive).Run()
         Sheets.AssertGeoreferenced(Path.Combine(geodatabase, "i25k533946_1.tif"), clipped:=True)
         Assert.False(File.Exists(Path.Combine(geodatabase, "I25K_denshichizu.cat")))
     End Sub

@@ -46,8 +46,8 @@ Friend Class Session
                                   OrderBy(Function(c) If(realPath(c) = "MyComputer://", 0, realPath(c).Length)).Last
                           Loop
                           tree.SelectedNode = node
-                          Click(f, "OK")
-                      End Sub)
+                      End Sub).
+            OnForm(Function(f) f.Controls.OfType(Of TreeView).Any, Sub(f) Click(f, "OK"))
     End Function
 
     Public Function OnForm(ready As Func(Of Form, Boolean), action As Action(Of Form)) As Session
