@@ -97,7 +97,14 @@ Public Class DvdTests
 
     <Fact>
     Public Sub ConvertsTheChosenSheetsAndNamesTheMissingArchive()
-        Dim ui = Convert(Sheets.DvdFolder({"533946", "533947", "533948"}, {"533946", "533947"}), output)
+        Dim ui = ChooseDvd(New Session, Sheets.DvdFolder({"533946", "533947", "533948"}, {"533946", "533947"})).
+            OnDialog(Sub(dialog)
+                         Session.Click(dialog, "MoveAllItem")
+                         Session.Click(dialog, "referenceButton4")
+                     End Sub).
+            OnFolderDialog(output).
+            OnDialog(Sub(dialog) Session.Click(dialog, "OKButton2"))
+        ui.Run()
         Assert.Equal({"以下のファイルが存在しないか、変換対象の画像が別の圧縮ファイルに含まれています。" & vbNewLine & "533948.zip", "変換が終了しました。"}, ui.Messages)
         Sheets.AssertGeoreferenced(Path.Combine(output, "i25k533946.tif"), clipped:=True)
         Sheets.AssertGeoreferenced(Path.Combine(output, "i25k533947.tif"), clipped:=True)
@@ -120,7 +127,13 @@ Public Class DvdTests
     <Fact>
     Public Sub SheetsGoIntoANewGeodatabaseAndItsCatalog()
         Dim geodatabase = Sheets.NewFolder("x.gdb")
-        Dim ui = Convert(Sheets.DvdFolder({"533946", "533947"}, {"533946", "533947"}), geodatabase, Sub(dialog) CType(Session.Find(dialog, "catalogchecbox2"), CheckBox).Checked = True)
+        Dim offered As Boolean
+        Dim ui = Convert(Sheets.DvdFolder({"533946", "533947"}, {"533946", "533947"}), geodatabase,
+                         Sub(dialog)
+                             offered = Session.Find(dialog, "catalogchecbox2").Enabled
+                             CType(Session.Find(dialog, "catalogchecbox2"), CheckBox).Checked = True
+                         End Sub)
+        Assert.True(offered)
         Assert.Equal({"変換が終了しました。"}, ui.Messages)
         GeodatabaseTests.AssertLoaded(geodatabase, "533946", "533947")
     End Sub
