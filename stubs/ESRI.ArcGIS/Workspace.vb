@@ -71,23 +71,17 @@ Namespace Geodatabase
     End Interface
 
     Public Interface IGeometryDefEdit
-        WriteOnly Property GeometryType_2 As esriGeometryType
+        Property GeometryType_2 As esriGeometryType
         WriteOnly Property GridCount_2 As Integer
         WriteOnly Property GridSize_2(index As Integer) As Double
-        WriteOnly Property SpatialReference_2 As ISpatialReference
+        Property SpatialReference_2 As ISpatialReference
     End Interface
 
     Public Class GeometryDef
         Implements IGeometryDef, IGeometryDefEdit
-        Friend GeometryType As esriGeometryType
-        Friend GridSizes As Double() = {}
-        Friend SpatialReference As ISpatialReference
-
-        Public WriteOnly Property GeometryType_2 As esriGeometryType Implements IGeometryDefEdit.GeometryType_2
-            Set(value As esriGeometryType)
-                GeometryType = value
-            End Set
-        End Property
+        Private GridSizes As Double() = {}
+        Public Property GeometryType_2 As esriGeometryType Implements IGeometryDefEdit.GeometryType_2
+        Public Property SpatialReference_2 As ISpatialReference Implements IGeometryDefEdit.SpatialReference_2
 
         Public WriteOnly Property GridCount_2 As Integer Implements IGeometryDefEdit.GridCount_2
             Set(value As Integer)
@@ -98,12 +92,6 @@ Namespace Geodatabase
         Public WriteOnly Property GridSize_2(index As Integer) As Double Implements IGeometryDefEdit.GridSize_2
             Set(value As Double)
                 GridSizes(index) = value
-            End Set
-        End Property
-
-        Public WriteOnly Property SpatialReference_2 As ISpatialReference Implements IGeometryDefEdit.SpatialReference_2
-            Set(value As ISpatialReference)
-                SpatialReference = value
             End Set
         End Property
     End Class
@@ -119,36 +107,17 @@ Namespace Geodatabase
     End Interface
 
     Public Interface IFieldEdit2
-        WriteOnly Property Name_2 As String
-        WriteOnly Property Type_2 As esriFieldType
-        WriteOnly Property GeometryDef_2 As IGeometryDef
+        Property Name_2 As String
+        Property Type_2 As esriFieldType
+        Property GeometryDef_2 As IGeometryDef
         Property RasterDef As IRasterDef
     End Interface
 
     Public Class Field
         Implements IField, IFieldEdit2
-        Friend Name As String
-        Friend Type As esriFieldType
-        Friend GeometryDef As IGeometryDef
-
-        Public WriteOnly Property Name_2 As String Implements IFieldEdit2.Name_2
-            Set(value As String)
-                Name = value
-            End Set
-        End Property
-
-        Public WriteOnly Property Type_2 As esriFieldType Implements IFieldEdit2.Type_2
-            Set(value As esriFieldType)
-                Type = value
-            End Set
-        End Property
-
-        Public WriteOnly Property GeometryDef_2 As IGeometryDef Implements IFieldEdit2.GeometryDef_2
-            Set(value As IGeometryDef)
-                GeometryDef = value
-            End Set
-        End Property
-
+        Public Property Name_2 As String Implements IFieldEdit2.Name_2
+        Public Property Type_2 As esriFieldType Implements IFieldEdit2.Type_2
+        Public Property GeometryDef_2 As IGeometryDef Implements IFieldEdit2.GeometryDef_2
         Public Property RasterDef As IRasterDef Implements IFieldEdit2.RasterDef
     End Class
 
@@ -230,7 +199,7 @@ Namespace Geodatabase
         Public Function CreateRasterCatalog(name As String, fields As IFields, shapeFieldName As String, rasterFieldName As String, configKeyword As String) As IRasterCatalog Implements IRasterWorkspaceEx.CreateRasterCatalog
             Dim table = Path.Combine(folder, name & ".cat")
             If Not geodatabase OrElse File.Exists(table) Then Throw New IOException("ラスター カタログ " & name & " は作れません")
-            Dim names = CType(fields, Fields).Items.Select(Function(f) CType(f, Field).Name)
+            Dim names = CType(fields, Fields).Items.Select(Function(f) CType(f, Field).Name_2)
             If Not names.Contains(shapeFieldName) OrElse Not names.Contains(rasterFieldName) Then
                 Throw New ArgumentException("フィールド " & shapeFieldName & ", " & rasterFieldName & " がありません")
             End If
