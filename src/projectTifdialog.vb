@@ -1491,8 +1491,8 @@ Public Class projectTifdialog
     End Sub
 
     ''' <summary>
-    ''' Warps every selected sheet first, then defines the projection, copies and loads into the
-    ''' catalog one extraction subfolder at a time.
+    ''' Warps every selected sheet first, then defines the projection and copies one extraction
+    ''' subfolder at a time, and loads the catalog once after the last folder.
     ''' </summary>
     Private Sub OKButton2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton2.Click
 
@@ -1985,7 +1985,8 @@ Public Class projectTifdialog
             Tiff_N2 = Nothing
 
 
-            If rcatalogcheck = True Then
+            ' LoadRasterFuncDVD はワークスペースのラスタをすべて読み込むので、最後のフォルダの後に 1 度だけ呼ぶ。
+            If rcatalogcheck = True And pcp = Folda.Count - 1 Then
                 'プログレスバーの表示を変更
                 g_pProgDlg2.Description = ""
                 g_pStepProg.Message = " ラスター カタログに追加しています・・・"

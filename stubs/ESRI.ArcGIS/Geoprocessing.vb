@@ -214,8 +214,8 @@ End Namespace
 
 Namespace ConversionTools
     ''' <summary>
-    ''' 入力のラスタ (; 区切り) を Output_Geodatabase のラスタ カタログに 1 行ずつ読み込む。同じ名前の行があれば、
-    ''' OverwriteOutput なら置き換え、そうでなければ失敗する。
+    ''' 入力のラスタ (; 区切り) を Output_Geodatabase のラスタ カタログに 1 行ずつ読み込む。同じラスタをもう一度
+    ''' 読み込めば、行がもう 1 つ増える。
     ''' </summary>
     Public Class RasterToGeodatabase
         Inherits Geoprocessor.GPTool
@@ -230,14 +230,7 @@ Namespace ConversionTools
                 Dim name = Path.GetFileNameWithoutExtension(r.File)
                 Dim e = r.Extent
                 Dim shape = String.Join(" ", {e.XMin, e.YMin, e.XMax, e.YMax}.Select(Function(v) v.ToString("R", CultureInfo.InvariantCulture)))
-                Dim old = rows.FindIndex(1, Function(row) row.Split(vbTab(0))(1) = name)
-                If old < 0 Then
-                    rows.Add(rows.Count & vbTab & name & vbTab & shape)
-                ElseIf gp.OverwriteOutput Then
-                    rows(old) = rows(old).Split(vbTab(0))(0) & vbTab & name & vbTab & shape
-                Else
-                    Throw New IOException(name & " はカタログにすでにあります")
-                End If
+                rows.Add(rows.Count & vbTab & name & vbTab & shape)
             Next
             File.WriteAllLines(table, rows)
             Return Norm(CStr(Output_Geodatabase))
