@@ -716,18 +716,22 @@ Public Class projectTifdialog
                 FileClose(i + 1)
 
             Next
-        Catch ex As Exception
 
+            Me.Update()
+
+            MsgBox("変換が終了しました。", MsgBoxStyle.OkOnly, "電子地形図25000")
+        Catch ex As Exception
+            ' 図郭の変換に失敗したときは、開いている管理ファイルを閉じ、失敗を知らせて終わる。
+            FileClose(i + 1)
+            MsgBox("変換に失敗しました。", MsgBoxStyle.Critical, "電子地形図25000")
         End Try
 
-        Me.Update()
-
-        MsgBox("変換が終了しました。", MsgBoxStyle.OkOnly, "電子地形図25000")
-
-        'プログレスバーをHIDE
-        g_pProgDlg2.CancelEnabled = True
-        g_pStepProg.Hide()
-        g_pProgDlg2.HideDialog()
+        'プログレスバーをHIDE (一致する画像がなければ作られていない)
+        If Not g_pProgDlg2 Is Nothing Then
+            g_pProgDlg2.CancelEnabled = True
+            g_pStepProg.Hide()
+            g_pProgDlg2.HideDialog()
+        End If
 
         Me.Close()
 
@@ -998,8 +1002,7 @@ Public Class projectTifdialog
 
     ''' <summary>
     ''' Copies the projected warp raster to the output folder or geodatabase under a unique i25k
-    ''' name. All exceptions are caught and discarded, so a failed copy leaves pResultCopy as the
-    ''' caller passed it.
+    ''' name. A failed copy is passed on to the caller, which reports the run as failed.
     ''' </summary>
     Private Sub CopyRasterFunc(ByRef OutTiffName As String, ByVal checkFormat As String, ByRef pResultDef As IGeoProcessorResult, ByVal NewRasName As String, ByRef pResultCopy As IGeoProcessorResult)
         Try
@@ -1153,7 +1156,7 @@ Public Class projectTifdialog
             pRWFactry = Nothing
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -1608,6 +1611,11 @@ Public Class projectTifdialog
         '//パス名を取得する
         Dim listResult As New List(Of String)
         RemoveWorldFile(uzippathes, listResult)
+        ' 変換できる画像がない (RemoveWorldFile が知らせた) ときは、ここで終わる。
+        If listResult.Count = 0 Then
+            Me.Close()
+            Exit Sub
+        End If
 
         '変換数を確認する（Warp作成のため）
         Dim RasterCount As Integer = listResult.Count
@@ -1762,6 +1770,13 @@ Public Class projectTifdialog
                                 ClipRasterTIF(fNameType, inputMeshIndex, ClipResult, Data, LayerRowCount, LayerCulmCount)
                             End If
 
+                            ' 切り抜きに失敗した (メッセージを出し、フォームを閉じた) ときは、管理ファイルを閉じて終わる。
+                            If ClipResult Is Nothing Then
+                                FileClose(1)
+                                g_pStepProg.Hide()
+                                g_pProgDlg2.HideDialog()
+                                Exit Sub
+                            End If
 
                             ''//切り抜いたラスタをレイヤとして読み込む
                             pRasterLayer2.CreateFromFilePath(ClipResult.ReturnValue.ToString)
@@ -1965,6 +1980,9 @@ Public Class projectTifdialog
 
 
                     MsgBox("投影法の定義に失敗しました。", MsgBoxStyle.Critical)
+                    g_pStepProg.Hide()
+                    g_pProgDlg2.HideDialog()
+                    Me.Close()
 
                     Exit Sub
 

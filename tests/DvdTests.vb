@@ -125,6 +125,21 @@ Public Class DvdTests
     End Sub
 
     <Fact>
+    Public Sub StopsWhenASheetCannotBeClippedOrNoArchiveHoldsAnImage()
+        Dim outside = Sheets.DvdFolder({"533946"}, {"533946"})
+        File.WriteAllLines(Path.Combine(outside, "KANRI2KN.CSV"), {"header", Sheets.ManagementRow("533946", New Drawing.Rectangle(100, 100, 30, 22))})
+        Assert.Equal({"切り抜きに失敗しました。"}, Convert(outside, output).Messages)
+        ' 管理ファイルは閉じられ、次の DVD も読める
+        Dim withoutImage = Sheets.DvdFolder({"533946"}, {})
+        Using zip As New Ionic.Zip.ZipFile
+            zip.AddEntry("533946/readme.txt", "")
+            zip.Save(Path.Combine(withoutImage, "DATA", "533946.zip"))
+        End Using
+        Assert.Equal({"変換可能な画像が見つかりません。"}, Convert(withoutImage, output).Messages)
+        Assert.Empty(Directory.GetFiles(output))
+    End Sub
+
+    <Fact>
     Public Sub SheetsGoIntoANewGeodatabaseAndItsCatalog()
         Dim geodatabase = Sheets.NewFolder("x.gdb")
         Dim offered As Boolean

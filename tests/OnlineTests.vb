@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Reflection
 Imports BitMiracle.LibTiff.Classic
 
@@ -168,6 +169,26 @@ Public Class OnlineTests
         Assert.Equal({"重複した図郭が選択されています。変換を続行しますか？"}, ui.Messages)
         Assert.Empty(listed)
         Assert.Empty(Directory.GetFiles(output))
+    End Sub
+
+    <Fact>
+    Public Sub ReportsAFailedSheetAndConvertsNothingUnmatched()
+        Dim outside = Sheets.ManagementRow("533946", New Rectangle(100, 100, 30, 22))
+        Dim failed = Convert(New Session, {Sheets.OnlineArchive(input, "533946", ".tif", row:=outside)}, output)
+        failed.Run()
+        Assert.Equal({"切り抜きに失敗しました。", "変換に失敗しました。"}, failed.Messages)
+        ' 失敗した変換の管理ファイルは閉じられ、次の変換が読める
+        Convert(New Session, {Sheets.OnlineArchive(Sheets.NewFolder(), "533946", ".tif")}, output).Run()
+        Sheets.AssertGeoreferenced(Path.Combine(output, "i25k533946.tif"), clipped:=True)
+        Dim unmatched = Convert(New Session, {Sheets.OnlineArchive(Sheets.NewFolder(), "533947", ".tif", row:=Sheets.ManagementRow("533948"))}, output)
+        unmatched.Run()
+        Assert.Equal({"変換が終了しました。"}, unmatched.Messages)
+        Dim personal = Path.Combine(output, "x.mdb")
+        File.WriteAllText(personal, "")
+        Dim notCopied = Convert(New Session, {Sheets.OnlineArchive(Sheets.NewFolder(), "533947", ".tif")}, personal)
+        notCopied.Run()
+        Assert.Equal({"変換に失敗しました。"}, notCopied.Messages)
+        Assert.Equal(4, Directory.GetFiles(output).Length)
     End Sub
 
     <Fact>

@@ -22,9 +22,10 @@ Friend Module Sheets
 
     ''' <summary>
     ''' 管理ファイルの 1 行: 0 図郭記号、2 名前、13-36 北西・南西・南東・北東の角の緯度と経度 (度 分 秒)、
-    ''' 45-52 同じ角の画素の位置 (x, y)。
+    ''' 45-52 同じ角の画素の位置 (x, y)。画素の枠は frame (既定は Frame)。
     ''' </summary>
-    Public Function ManagementRow(id As String) As String
+    Public Function ManagementRow(id As String, Optional frame As Rectangle = Nothing) As String
+        If frame.IsEmpty Then frame = Sheets.Frame
         Dim fields(52) As String
         fields(0) = id
         fields(2) = "sheet" & id
@@ -57,12 +58,12 @@ Friend Module Sheets
     End Function
 
     ''' <summary>
-    ''' オンライン提供の ZIP ファイル &lt;id&gt;.zip: &lt;id&gt;/ に図郭の画像、ワールド ファイル、管理ファイル。
+    ''' オンライン提供の ZIP ファイル &lt;id&gt;.zip: &lt;id&gt;/ に図郭の画像、ワールド ファイル、管理ファイル (行は row、既定は id の行)。
     ''' </summary>
-    Public Function OnlineArchive(folder As String, id As String, extension As String, Optional withWorldFile As Boolean = True) As String
+    Public Function OnlineArchive(folder As String, id As String, extension As String, Optional withWorldFile As Boolean = True, Optional row As String = Nothing) As String
         Dim content = NewFolder(id)
         SheetImage(content, id, extension, withWorldFile)
-        File.WriteAllLines(Path.Combine(content, id & ".csv"), {"header", ManagementRow(id)})
+        File.WriteAllLines(Path.Combine(content, id & ".csv"), {"header", If(row, ManagementRow(id))})
         Return Archive(content, Path.Combine(folder, id & ".zip"))
     End Function
 
