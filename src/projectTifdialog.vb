@@ -261,6 +261,8 @@ Public Class projectTifdialog
         ' The catalog is created only in a geodatabase that holds no raster dataset and no raster
         ' catalog, and a failing enumeration is rejected the same way. This check runs before
         ' extraction, so a rejected output stops the run early.
+        ' 無効になったチェック ボックスや、もう一方のタブでのチェックでは作らない。
+        rcatalogcheck = catalogchecbox.Enabled And catalogchecbox.Checked
         If rcatalogcheck = True Then
 
             '新規ファイル ジオデータベース かどうか取得するフラグを追加する
@@ -757,7 +759,8 @@ Public Class projectTifdialog
     Private Sub OutputWS_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OutputWS.TextChanged
 
 
-        ' Disabling the checkbox does not clear Checked, so rcatalogcheck keeps its last value.
+        ' Disabling the checkbox does not clear Checked, so rcatalogcheck keeps its last value until
+        ' OK reads the box again.
         If (Strings.Right(Trim(OutputWS.Text), 3) = "gdb") Or (Strings.Right(Trim(OutputWS.Text), 3) = "mdb") Then
             catalogchecbox.Enabled = True
         Else
@@ -1520,6 +1523,7 @@ Public Class projectTifdialog
         pTC.CancelOnKeyPress = False
 
 
+        rcatalogcheck = catalogchecbox2.Enabled And catalogchecbox2.Checked
         If rcatalogcheck = True Then
 
             '新規ファイル ジオデータベース かどうか取得するフラグを追加する

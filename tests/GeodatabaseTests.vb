@@ -56,6 +56,22 @@ Public Class GeodatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ACatalogCheckedForAGeodatabaseIsNotMadeInAFolderChosenLater()
+        Dim folder = Sheets.NewFolder()
+        Dim ui = New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
+            OnFileDialog(Sheets.OnlineArchive(input, "533946", ".tif")).
+            OnDialog(Sub(dialog)
+                         Session.Find(dialog, "OutputWS").Text = geodatabase
+                         CType(Session.Find(dialog, "catalogchecbox"), CheckBox).Checked = True
+                         Session.Find(dialog, "OutputWS").Text = folder
+                         Session.Click(dialog, "OKButton")
+                     End Sub)
+        ui.Run()
+        Assert.Equal({"変換が終了しました。"}, ui.Messages)
+        Sheets.AssertGeoreferenced(Path.Combine(folder, "i25k533946.tif"), clipped:=True)
+    End Sub
+
+    <Fact>
     Public Sub WithoutTheCatalogASecondRunAddsASuffix()
         Dim archive = Sheets.OnlineArchive(input, "533946", ".tif")
         ConvertOnline(False, archive).Run()
