@@ -31,8 +31,9 @@ Public Class RasterProject
             Dim frame = New projectTifdialog(My.ArcMap.Application)
             ' Modal, so this blocks until the user closes the dialog.
             frame.ShowDialog()
+            frame.Dispose()
         Catch ex As System.IO.IOException
-            Console.WriteLine("エラー:{0}", ex.Message)
+            MsgBox(String.Format("エラー:{0}", ex.Message), MsgBoxStyle.Critical)
         End Try
         ' Reached after the dialog closes or an IOException is caught; any other exception skips
         ' this tool reset.

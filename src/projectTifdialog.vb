@@ -302,6 +302,8 @@ Public Class projectTifdialog
 
             ' CatalogFileName fixes the catalog name that LoadRasterFunc later loads into.
             CreateRasterCatalog(CatalogFileName, pSourceGDBWs)
+            ' 作成に失敗すると出力先が消されるので、変換しない。
+            If OutputWS.Text = "" Then Exit Sub
 
             pSourceGDBWs = Nothing
 
@@ -382,8 +384,8 @@ Public Class projectTifdialog
                     Dim KanriFileName As String
                     KanriFileName = System.IO.Path.GetDirectoryName(KanriNames(i))
 
-                    '1行目は見出しのため読み飛ばす
-                    If m = 1 Then
+                    '1行目は見出しのため読み飛ばす (図郭記号が数字でない行も)
+                    If m = 1 Or Not IsNumeric(Split(LineData, ",")(0)) Then
                     Else
 
                         Dim b() As String = Split(LineData, ",")
@@ -1476,8 +1478,8 @@ Public Class projectTifdialog
             '1行読み込み
             GetLine = LineInput(1)
 
-            '2行目以降なら分割処理
-            If i <> 1 Then
+            '2行目以降なら分割処理 (図郭記号が数字でない行は読み飛ばす)
+            If i <> 1 And IsNumeric(Split(GetLine, ",")(0)) Then
                 Data = Split(GetLine, ",")
 
                 ResId = CType(Data(0), Long)
@@ -1562,6 +1564,7 @@ Public Class projectTifdialog
             nf_fgdbChk = Trim(OutputWS2.Text)
 
             CreateRasterCatalog(CatalogFileName, pSourceGDBWs)
+            If OutputWS2.Text = "" Then Exit Sub
 
             pSourceGDBWs = Nothing
 
@@ -1653,8 +1656,8 @@ Public Class projectTifdialog
 
             GetLine = LineInput(1)
 
-            '2行目以降なら分割処理
-            If m1 <> 1 Then
+            '2行目以降なら分割処理 (図郭記号が数字でない行は読み飛ばす)
+            If m1 <> 1 And IsNumeric(Split(GetLine, ",")(0)) Then
                 Data = Split(GetLine, ",")
 
                 ResId = CType(Data(0), Long)
@@ -2243,8 +2246,8 @@ Public Class projectTifdialog
         For s = 0 To OutIndex.Items.Count - 1
 
             ' Itempath must have the same count and order as OutIndex, since s runs over OutIndex.
-            ' Missing archives are gathered and shown in one message, and extraction errors are
-            ' discarded.
+            ' Missing archives are gathered and shown in one message, and an extraction error is
+            ' shown as in UnzipFunc.
             If System.IO.File.Exists(Itempath(s)) Then
                 path = Itempath(s)
 
@@ -2261,7 +2264,7 @@ Public Class projectTifdialog
                             End If
                         Next
                     Catch ex As Exception
-
+                        MsgBox("ファイルの展開に失敗しました。", MsgBoxStyle.Critical, "解凍")
                     End Try
                 End Using
                 path = ""
@@ -2325,8 +2328,8 @@ Public Class projectTifdialog
                 '1行読み込み
                 GetLine = LineInput(1)
 
-                '2行目以降なら分割処理
-                If i <> 1 Then
+                '2行目以降なら分割処理 (図郭記号が数字でない行は読み飛ばす)
+                If i <> 1 And IsNumeric(Split(GetLine, ",")(0)) Then
                     Data = Split(GetLine, ",")
 
                     ResId = CType(Data(0), Long)
