@@ -28,7 +28,8 @@ Public Class projectTifdialog
     Private OpenFileDialog As New OpenFileDialog
     Private FolderBrowserDialog As New FolderBrowserDialog
     ''' <summary>
-    ''' Both tabs share these flags, so a checkbox on either tab overwrites the same field.
+    ''' Both tabs share these flags, so a checkbox on either tab overwrites the same field, and each
+    ''' OK first reads its own tab's boxes into them.
     ''' clipcheck starts True because the designer sets Checked on the clip boxes after their
     ''' WithEvents handlers are bound.
     ''' </summary>
@@ -261,8 +262,10 @@ Public Class projectTifdialog
         ' The catalog is created only in a geodatabase that holds no raster dataset and no raster
         ' catalog, and a failing enumeration is rejected the same way. This check runs before
         ' extraction, so a rejected output stops the run early.
-        ' 無効になったチェック ボックスや、もう一方のタブでのチェックでは作らない。
+        ' 選択はこのタブのチェック ボックスから読む。カタログは、無効になったチェック ボックスでは作らない。
         rcatalogcheck = catalogchecbox.Enabled And catalogchecbox.Checked
+        clipcheck = clipcheckbox.Checked
+        colorcheck = colorcheckbox.Checked
         If rcatalogcheck = True Then
 
             '新規ファイル ジオデータベース かどうか取得するフラグを追加する
@@ -509,8 +512,7 @@ Public Class projectTifdialog
                                 ElseIf OutExtension = ".jpg" Then
                                     OutFormat = "JPEG"
                                     ' Setting the shared field here also skips the colormap for
-                                    ' later sheets, and for later runs until the checkbox changes
-                                    ' again.
+                                    ' later sheets of this run.
                                     colorcheck = False
                                 End If
 
@@ -1525,7 +1527,10 @@ Public Class projectTifdialog
         pTC.CancelOnKeyPress = False
 
 
+        ' 選択はこのタブのチェック ボックスから読む。
         rcatalogcheck = catalogchecbox2.Enabled And catalogchecbox2.Checked
+        clipcheck = clipcheckbox2.Checked
+        colorcheck = colorcheckbox2.Checked
         If rcatalogcheck = True Then
 
             '新規ファイル ジオデータベース かどうか取得するフラグを追加する

@@ -110,7 +110,9 @@ Public Class OnlineTests
 
     <Fact>
     Public Sub ConvertsTiffAndJpegSheetsIntoTheFolder()
-        Dim ui = Convert(New Session, {Sheets.OnlineArchive(input, "533946", ".tif"), Sheets.OnlineArchive(input, "533947", ".jpg")}, output)
+        ' DVD 版のタブのチェック ボックスは、このタブの変換に関わらない
+        Dim otherTab = Sub(dialog As Form) CType(Session.Find(dialog, "clipcheckbox2"), CheckBox).Checked = False
+        Dim ui = Convert(New Session, {Sheets.OnlineArchive(input, "533946", ".tif"), Sheets.OnlineArchive(input, "533947", ".jpg")}, output, otherTab)
         ui.Run()
         Assert.Equal({"変換が終了しました。"}, ui.Messages)
         Sheets.AssertGeoreferenced(Path.Combine(output, "i25k533946.tif"), clipped:=True)
