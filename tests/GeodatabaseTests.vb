@@ -7,14 +7,16 @@ Public Class GeodatabaseTests
     Private ReadOnly geodatabase As String = Sheets.NewFolder("x.gdb")
 
     ''' <summary>
-    ''' オンライン版のタブで ZIP ファイルを選び、出力先をジオデータベースにして OK を押す。
+    ''' オンライン版のタブで ZIP ファイルを選び、出力先をジオデータベースにして (laterOutput があれば、
+    ''' カタログを選んだ後でそれに変えて) OK を押す。
     ''' </summary>
-    Private Function ConvertOnline(catalog As Boolean, ParamArray archives As String()) As Session
+    Private Function ConvertOnline(catalog As Boolean, archives As String(), Optional laterOutput As String = Nothing) As Session
         Return New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
             OnFileDialog(archives).
             OnDialog(Sub(dialog)
                          Session.Find(dialog, "OutputWS").Text = geodatabase
                          CType(Session.Find(dialog, "catalogchecbox"), CheckBox).Checked = catalog
+                         If laterOutput IsNot Nothing Then Session.Find(dialog, "OutputWS").Text = laterOutput
                          Session.Click(dialog, "OKButton")
                      End Sub)
     End Function
@@ -33,7 +35,7 @@ Public Class GeodatabaseTests
 
     <Fact>
     Public Sub OnlineSheetsGoIntoANewGeodatabaseAndItsCatalog()
-        Dim ui = ConvertOnline(True, Sheets.OnlineArchive(input, "533946", ".tif"), Sheets.OnlineArchive(input, "533947", ".jpg"))
+        Dim ui = ConvertOnline(True, {Sheets.OnlineArchive(input, "533946", ".tif"), Sheets.OnlineArchive(input, "533947", ".jpg")})
         ui.Run()
         Assert.Equal({"変換が終了しました。"}, ui.Messages)
         AssertLoaded(geodatabase, "533946", "533947")
@@ -42,9 +44,9 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub RefusesACatalogInAGeodatabaseThatIsNotNew()
         Dim archive = Sheets.OnlineArchive(input, "533946", ".tif")
-        ConvertOnline(True, archive).Run()
+        ConvertOnline(True, {archive}).Run()
         Dim cleared As String = Nothing
-        Dim ui = ConvertOnline(True, archive).OnDialog(
+        Dim ui = ConvertOnline(True, {archive}).OnDialog(
             Sub(dialog)
                 cleared = Session.Find(dialog, "OutputWS").Text
                 Session.Click(dialog, "キャンセル")
@@ -58,14 +60,7 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub ACatalogCheckedForAGeodatabaseIsNotMadeInAFolderChosenLater()
         Dim folder = Sheets.NewFolder()
-        Dim ui = New Session().OnDialog(Sub(dialog) Session.Click(dialog, "ImportZipButton")).
-            OnFileDialog(Sheets.OnlineArchive(input, "533946", ".tif")).
-            OnDialog(Sub(dialog)
-                         Session.Find(dialog, "OutputWS").Text = geodatabase
-                         CType(Session.Find(dialog, "catalogchecbox"), CheckBox).Checked = True
-                         Session.Find(dialog, "OutputWS").Text = folder
-                         Session.Click(dialog, "OKButton")
-                     End Sub)
+        Dim ui = ConvertOnline(True, {Sheets.OnlineArchive(input, "533946", ".tif")}, folder)
         ui.Run()
         Assert.Equal({"変換が終了しました。"}, ui.Messages)
         Sheets.AssertGeoreferenced(Path.Combine(folder, "i25k533946.tif"), clipped:=True)
@@ -74,8 +69,8 @@ Public Class GeodatabaseTests
     <Fact>
     Public Sub WithoutTheCatalogASecondRunAddsASuffix()
         Dim archive = Sheets.OnlineArchive(input, "533946", ".tif")
-        ConvertOnline(False, archive).Run()
-        ConvertOnline(False, archive).Run()
+        ConvertOnline(False, {archive}).Run()
+        ConvertOnline(False, {archive}).Run()
         Sheets.AssertGeoreferenced(Path.Combine(geodatabase, "i25k533946_1.tif"), clipped:=True)
         Assert.False(File.Exists(Path.Combine(geodatabase, "I25K_denshichizu.cat")))
     End Sub
