@@ -1,5 +1,4 @@
 Imports System
-Imports x = System.Windows.Forms
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.esriSystem
@@ -7,7 +6,6 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Display
-Imports ESRI.ArcGIS.esriFramework
 Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.Catalog
