@@ -526,10 +526,10 @@ Public Class projectTifdialog
                                     ShiftTIF(RasForShift, fNameType, h1, LayerRowCount, pResultShift)
                                 End If
 
+                                Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
                                 Dim pSouthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pSouthWestPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pSouthEastPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pNorthEastPoint_Origin3 As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pSouthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pNorthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
 
                                 If clipcheck = True Then
 
@@ -553,54 +553,54 @@ Public Class projectTifdialog
                                     ' clipped extent, in the order (XMin,YMax), (XMin,YMin),
                                     ' (XMax,YMin), (XMax,YMax). That order must stay aligned with
                                     ' the four target corners added to OutRasterPtColn.
+                                    pNorthWestPoint_Origin.X = pRasterLayer2.VisibleExtent.XMin
+                                    pNorthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
+
                                     pSouthWestPoint_Origin.X = pRasterLayer2.VisibleExtent.XMin
-                                    pSouthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
+                                    pSouthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMin
 
-                                    pSouthWestPoint_Origin2.X = pRasterLayer2.VisibleExtent.XMin
-                                    pSouthWestPoint_Origin2.Y = pRasterLayer2.VisibleExtent.YMin
+                                    pSouthEastPoint_Origin.X = pRasterLayer2.VisibleExtent.XMax
+                                    pSouthEastPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMin
 
-                                    pSouthEastPoint_Origin2.X = pRasterLayer2.VisibleExtent.XMax
-                                    pSouthEastPoint_Origin2.Y = pRasterLayer2.VisibleExtent.YMin
-
-                                    pNorthEastPoint_Origin3.X = pRasterLayer2.VisibleExtent.XMax
-                                    pNorthEastPoint_Origin3.Y = pRasterLayer2.VisibleExtent.YMax
+                                    pNorthEastPoint_Origin.X = pRasterLayer2.VisibleExtent.XMax
+                                    pNorthEastPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
 
                                 ElseIf clipcheck = False Then
 
                                     ' Without clipping, the source points come from CSV columns 45
                                     ' to 52 as four X/Y pairs. Each Y is negated, so 350 becomes
                                     ' -350, matching the negation used for the clip rectangle.
-                                    pSouthWestPoint_Origin.X = Double.Parse(b(45))
-                                    pSouthWestPoint_Origin.Y = Double.Parse(-b(46))
+                                    pNorthWestPoint_Origin.X = Double.Parse(b(45))
+                                    pNorthWestPoint_Origin.Y = Double.Parse(-b(46))
 
-                                    pSouthWestPoint_Origin2.X = Double.Parse(b(47))
-                                    pSouthWestPoint_Origin2.Y = Double.Parse(-b(48))
+                                    pSouthWestPoint_Origin.X = Double.Parse(b(47))
+                                    pSouthWestPoint_Origin.Y = Double.Parse(-b(48))
 
-                                    pSouthEastPoint_Origin2.X = Double.Parse(b(49))
-                                    pSouthEastPoint_Origin2.Y = Double.Parse(-b(50))
+                                    pSouthEastPoint_Origin.X = Double.Parse(b(49))
+                                    pSouthEastPoint_Origin.Y = Double.Parse(-b(50))
 
-                                    pNorthEastPoint_Origin3.X = Double.Parse(b(51))
-                                    pNorthEastPoint_Origin3.Y = Double.Parse(-b(52))
+                                    pNorthEastPoint_Origin.X = Double.Parse(b(51))
+                                    pNorthEastPoint_Origin.Y = Double.Parse(-b(52))
 
                                 End If
 
-                                Dim pSouthWestPoint_Origin3 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pSouthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pNorthEastPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                                Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pNorthWestPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pSouthWestPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pSouthEastPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                                Dim pNorthEastPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
 
                                 '度分秒を経緯度に変換
-                                pSouthWestPoint_Origin3.X = Double.Parse(b(16) + b(17) / 60 + b(18) / 3600)
-                                pSouthWestPoint_Origin3.Y = Double.Parse(b(13) + b(14) / 60 + b(15) / 3600)
+                                pNorthWestPoint_LatLon.X = Double.Parse(b(16) + b(17) / 60 + b(18) / 3600)
+                                pNorthWestPoint_LatLon.Y = Double.Parse(b(13) + b(14) / 60 + b(15) / 3600)
 
-                                pSouthEastPoint_Origin.X = Double.Parse(b(22) + b(23) / 60 + b(24) / 3600)
-                                pSouthEastPoint_Origin.Y = Double.Parse(b(19) + b(20) / 60 + b(21) / 3600)
+                                pSouthWestPoint_LatLon.X = Double.Parse(b(22) + b(23) / 60 + b(24) / 3600)
+                                pSouthWestPoint_LatLon.Y = Double.Parse(b(19) + b(20) / 60 + b(21) / 3600)
 
-                                pNorthEastPoint_Origin2.X = Double.Parse(b(28) + b(29) / 60 + b(30) / 3600)
-                                pNorthEastPoint_Origin2.Y = Double.Parse(b(25) + b(26) / 60 + b(27) / 3600)
+                                pSouthEastPoint_LatLon.X = Double.Parse(b(28) + b(29) / 60 + b(30) / 3600)
+                                pSouthEastPoint_LatLon.Y = Double.Parse(b(25) + b(26) / 60 + b(27) / 3600)
 
-                                pNorthWestPoint_Origin.X = Double.Parse(b(34) + b(35) / 60 + b(36) / 3600)
-                                pNorthWestPoint_Origin.Y = Double.Parse(b(31) + b(32) / 60 + b(33) / 3600)
+                                pNorthEastPoint_LatLon.X = Double.Parse(b(34) + b(35) / 60 + b(36) / 3600)
+                                pNorthEastPoint_LatLon.Y = Double.Parse(b(31) + b(32) / 60 + b(33) / 3600)
 
 
                                 Dim pRasterGeoProc As IRasterGeometryProc = New RasterGeometryProc
@@ -608,15 +608,15 @@ Public Class projectTifdialog
                                 Dim RasterPtColn As IPointCollection = New Multipoint
                                 Dim OutRasterPtColn As IPointCollection = New Multipoint
 
+                                RasterPtColn.AddPoint(pNorthWestPoint_Origin)
                                 RasterPtColn.AddPoint(pSouthWestPoint_Origin)
-                                RasterPtColn.AddPoint(pSouthWestPoint_Origin2)
-                                RasterPtColn.AddPoint(pSouthEastPoint_Origin2)
-                                RasterPtColn.AddPoint(pNorthEastPoint_Origin3)
+                                RasterPtColn.AddPoint(pSouthEastPoint_Origin)
+                                RasterPtColn.AddPoint(pNorthEastPoint_Origin)
 
-                                OutRasterPtColn.AddPoint(pSouthWestPoint_Origin3)
-                                OutRasterPtColn.AddPoint(pSouthEastPoint_Origin)
-                                OutRasterPtColn.AddPoint(pNorthEastPoint_Origin2)
-                                OutRasterPtColn.AddPoint(pNorthWestPoint_Origin)
+                                OutRasterPtColn.AddPoint(pNorthWestPoint_LatLon)
+                                OutRasterPtColn.AddPoint(pSouthWestPoint_LatLon)
+                                OutRasterPtColn.AddPoint(pSouthEastPoint_LatLon)
+                                OutRasterPtColn.AddPoint(pNorthEastPoint_LatLon)
 
                                 Dim RasterForShift As IRaster
                                 ' The warp input must be in the same coordinate space as the
@@ -655,15 +655,15 @@ Public Class projectTifdialog
                                 OutRastreNames = fNameType & "\" & h1 & "_Warp.tif"
                                 pRasterGeoProc.Rectify(OutRastreNames, "TIFF", RasterForShift)
 
-                                pSouthWestPoint_Origin = New ESRI.ArcGIS.Geometry.Point
-                                pSouthWestPoint_Origin2 = New ESRI.ArcGIS.Geometry.Point
-                                pSouthEastPoint_Origin2 = New ESRI.ArcGIS.Geometry.Point
-                                pNorthEastPoint_Origin3 = New ESRI.ArcGIS.Geometry.Point
-
-                                pSouthWestPoint_Origin3 = New ESRI.ArcGIS.Geometry.Point
-                                pSouthEastPoint_Origin = New ESRI.ArcGIS.Geometry.Point
-                                pNorthEastPoint_Origin2 = New ESRI.ArcGIS.Geometry.Point
                                 pNorthWestPoint_Origin = New ESRI.ArcGIS.Geometry.Point
+                                pSouthWestPoint_Origin = New ESRI.ArcGIS.Geometry.Point
+                                pSouthEastPoint_Origin = New ESRI.ArcGIS.Geometry.Point
+                                pNorthEastPoint_Origin = New ESRI.ArcGIS.Geometry.Point
+
+                                pNorthWestPoint_LatLon = New ESRI.ArcGIS.Geometry.Point
+                                pSouthWestPoint_LatLon = New ESRI.ArcGIS.Geometry.Point
+                                pSouthEastPoint_LatLon = New ESRI.ArcGIS.Geometry.Point
+                                pNorthEastPoint_LatLon = New ESRI.ArcGIS.Geometry.Point
 
                                 Dim pResultDef As IGeoProcessorResult = Nothing
 
@@ -1760,10 +1760,10 @@ Public Class projectTifdialog
                             ShiftTIF(RasForShift, fNameType, inputMeshIndex, LayerRowCount, pResultShift)
                         End If
 
+                        Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
                         Dim pSouthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pSouthWestPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pSouthEastPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pNorthEastPoint_Origin3 As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pSouthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pNorthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
 
                         If clipcheck = True Then
 
@@ -1793,68 +1793,68 @@ Public Class projectTifdialog
                             ''//切り抜いたラスタをレイヤとして読み込む
                             pRasterLayer2.CreateFromFilePath(ClipResult.ReturnValue.ToString)
 
+                            pNorthWestPoint_Origin.X = pRasterLayer2.VisibleExtent.XMin
+                            pNorthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
+
                             pSouthWestPoint_Origin.X = pRasterLayer2.VisibleExtent.XMin
-                            pSouthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
+                            pSouthWestPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMin
 
-                            pSouthWestPoint_Origin2.X = pRasterLayer2.VisibleExtent.XMin
-                            pSouthWestPoint_Origin2.Y = pRasterLayer2.VisibleExtent.YMin
+                            pSouthEastPoint_Origin.X = pRasterLayer2.VisibleExtent.XMax
+                            pSouthEastPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMin
 
-                            pSouthEastPoint_Origin2.X = pRasterLayer2.VisibleExtent.XMax
-                            pSouthEastPoint_Origin2.Y = pRasterLayer2.VisibleExtent.YMin
-
-                            pNorthEastPoint_Origin3.X = pRasterLayer2.VisibleExtent.XMax
-                            pNorthEastPoint_Origin3.Y = pRasterLayer2.VisibleExtent.YMax
+                            pNorthEastPoint_Origin.X = pRasterLayer2.VisibleExtent.XMax
+                            pNorthEastPoint_Origin.Y = pRasterLayer2.VisibleExtent.YMax
 
                         ElseIf clipcheck = False Then
 
                             'i25k切り出し前の座標
 
-                            pSouthWestPoint_Origin.X = Double.Parse(Data(45))
-                            pSouthWestPoint_Origin.Y = Double.Parse(-Data(46))
+                            pNorthWestPoint_Origin.X = Double.Parse(Data(45))
+                            pNorthWestPoint_Origin.Y = Double.Parse(-Data(46))
 
-                            pSouthWestPoint_Origin2.X = Double.Parse(Data(47))
-                            pSouthWestPoint_Origin2.Y = Double.Parse(-Data(48))
+                            pSouthWestPoint_Origin.X = Double.Parse(Data(47))
+                            pSouthWestPoint_Origin.Y = Double.Parse(-Data(48))
 
-                            pSouthEastPoint_Origin2.X = Double.Parse(Data(49))
-                            pSouthEastPoint_Origin2.Y = Double.Parse(-Data(50))
+                            pSouthEastPoint_Origin.X = Double.Parse(Data(49))
+                            pSouthEastPoint_Origin.Y = Double.Parse(-Data(50))
 
-                            pNorthEastPoint_Origin3.X = Double.Parse(Data(51))
-                            pNorthEastPoint_Origin3.Y = Double.Parse(-Data(52))
+                            pNorthEastPoint_Origin.X = Double.Parse(Data(51))
+                            pNorthEastPoint_Origin.Y = Double.Parse(-Data(52))
 
                         End If
 
-                        Dim pSouthWestPoint_Origin3 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pSouthEastPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pNorthEastPoint_Origin2 As IPoint = New ESRI.ArcGIS.Geometry.Point
-                        Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pNorthWestPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pSouthWestPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pSouthEastPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
+                        Dim pNorthEastPoint_LatLon As IPoint = New ESRI.ArcGIS.Geometry.Point
 
                         '得た座標を対応する経緯度に変換する（度、分、秒）
-                        pSouthWestPoint_Origin3.X = Double.Parse(Data(16) + Data(17) / 60 + Data(18) / 3600)
-                        pSouthWestPoint_Origin3.Y = Double.Parse(Data(13) + Data(14) / 60 + Data(15) / 3600)
+                        pNorthWestPoint_LatLon.X = Double.Parse(Data(16) + Data(17) / 60 + Data(18) / 3600)
+                        pNorthWestPoint_LatLon.Y = Double.Parse(Data(13) + Data(14) / 60 + Data(15) / 3600)
 
-                        pSouthEastPoint_Origin.X = Double.Parse(Data(22) + Data(23) / 60 + Data(24) / 3600)
-                        pSouthEastPoint_Origin.Y = Double.Parse(Data(19) + Data(20) / 60 + Data(21) / 3600)
+                        pSouthWestPoint_LatLon.X = Double.Parse(Data(22) + Data(23) / 60 + Data(24) / 3600)
+                        pSouthWestPoint_LatLon.Y = Double.Parse(Data(19) + Data(20) / 60 + Data(21) / 3600)
 
-                        pNorthEastPoint_Origin2.X = Double.Parse(Data(28) + Data(29) / 60 + Data(30) / 3600)
-                        pNorthEastPoint_Origin2.Y = Double.Parse(Data(25) + Data(26) / 60 + Data(27) / 3600)
+                        pSouthEastPoint_LatLon.X = Double.Parse(Data(28) + Data(29) / 60 + Data(30) / 3600)
+                        pSouthEastPoint_LatLon.Y = Double.Parse(Data(25) + Data(26) / 60 + Data(27) / 3600)
 
-                        pNorthWestPoint_Origin.X = Double.Parse(Data(34) + Data(35) / 60 + Data(36) / 3600)
-                        pNorthWestPoint_Origin.Y = Double.Parse(Data(31) + Data(32) / 60 + Data(33) / 3600)
+                        pNorthEastPoint_LatLon.X = Double.Parse(Data(34) + Data(35) / 60 + Data(36) / 3600)
+                        pNorthEastPoint_LatLon.Y = Double.Parse(Data(31) + Data(32) / 60 + Data(33) / 3600)
 
                         Dim pRasterGeoProc As IRasterGeometryProc = New RasterGeometryProc
 
                         Dim RasterPtColn As IPointCollection = New Multipoint
                         Dim OutRasterPtColn As IPointCollection = New Multipoint
 
+                        RasterPtColn.AddPoint(pNorthWestPoint_Origin)
                         RasterPtColn.AddPoint(pSouthWestPoint_Origin)
-                        RasterPtColn.AddPoint(pSouthWestPoint_Origin2)
-                        RasterPtColn.AddPoint(pSouthEastPoint_Origin2)
-                        RasterPtColn.AddPoint(pNorthEastPoint_Origin3)
+                        RasterPtColn.AddPoint(pSouthEastPoint_Origin)
+                        RasterPtColn.AddPoint(pNorthEastPoint_Origin)
 
-                        OutRasterPtColn.AddPoint(pSouthWestPoint_Origin3)
-                        OutRasterPtColn.AddPoint(pSouthEastPoint_Origin)
-                        OutRasterPtColn.AddPoint(pNorthEastPoint_Origin2)
-                        OutRasterPtColn.AddPoint(pNorthWestPoint_Origin)
+                        OutRasterPtColn.AddPoint(pNorthWestPoint_LatLon)
+                        OutRasterPtColn.AddPoint(pSouthWestPoint_LatLon)
+                        OutRasterPtColn.AddPoint(pSouthEastPoint_LatLon)
+                        OutRasterPtColn.AddPoint(pNorthEastPoint_LatLon)
 
                         Dim RasterForShift As IRaster
                         If clipcheck = True Then
