@@ -57,8 +57,8 @@ Public Class projectTifdialog
     Sub New()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ImportZipButton.Click
-        Dim OutName As Integer
+    Private Sub ImportZipButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ImportZipButton.Click
+        Dim SheetNumber As Integer
         Dim z As String
         Dim ZipFilename As New ArrayList
 
@@ -66,23 +66,23 @@ Public Class projectTifdialog
         OpenFileDialog.Filter = "ZIP file (*.zip)|*.zip"
 
         If OpenFileDialog.ShowDialog() = DialogResult.OK Then
-            Dim strlength As Integer
+            Dim FileIndex As Integer
             Dim s() As String
             s = OpenFileDialog.SafeFileNames
-            For strlength = 0 To s.Length - 1
+            For FileIndex = 0 To s.Length - 1
 
                 ' The first four characters must parse as an integer strictly between 3000 and
                 ' 7000; for example "5339abc.zip" gives 5339 and is accepted. A name shorter than
                 ' four characters makes Substring throw, which shows the error and drops the whole
                 ' selection. Other names are skipped without a message unless none pass.
                 Try
-                    z = s(strlength).Substring(0, 4)
+                    z = s(FileIndex).Substring(0, 4)
 
-                    If Integer.TryParse(z, OutName) Then
+                    If Integer.TryParse(z, SheetNumber) Then
 
                         If Integer.Parse(z) > 3000 And Integer.Parse(z) < 7000 Then
 
-                            ZipFilename.Add(OpenFileDialog.FileNames(strlength))
+                            ZipFilename.Add(OpenFileDialog.FileNames(FileIndex))
 
                         End If
                     End If
@@ -384,8 +384,8 @@ Public Class projectTifdialog
                 While Not EOF(i + 1)
 
                     Dim LineData As String = LineInput(i + 1)
-                    Dim KanriFileName As String
-                    KanriFileName = System.IO.Path.GetDirectoryName(KanriNames(i))
+                    Dim KanriFolder As String
+                    KanriFolder = System.IO.Path.GetDirectoryName(KanriNames(i))
 
                     '1行目は見出しのため読み飛ばす (図郭記号が数字でない行も)
                     If m = 1 Or Not IsNumeric(Split(LineData, ",")(0)) Then
@@ -409,7 +409,7 @@ Public Class projectTifdialog
                             ' CSV's folder path and its full path contains the row's id. A file
                             ' with the same id extracted from another archive is therefore not
                             ' taken for this CSV.
-                            Dim result As Integer = targetDir1.IndexOf(KanriFileName)
+                            Dim result As Integer = targetDir1.IndexOf(KanriFolder)
 
                             Dim indexOf As Integer = Rasname.IndexOf(h1)
 
@@ -448,7 +448,7 @@ Public Class projectTifdialog
                                 Dim flagCheck As Boolean = True
 
                                 'ファイル名を取得
-                                Dim fNameType As String
+                                Dim ImageFolder As String
                                 Dim RasForShift As IRaster2
                                 Dim RasterCreate_shift As IRaster2
                                 Dim format As String
@@ -456,7 +456,7 @@ Public Class projectTifdialog
                                 '//RasterName の中身はフルパス
                                 Dim TifName As String = System.IO.Path.GetFileName(targetPath)
 
-                                fNameType = Nothing
+                                ImageFolder = Nothing
 
                                 Dim RWFactry As New RasterWorkspaceFactory
                                 Dim ForShiftWorkspace As IRasterWorkspace
@@ -472,8 +472,8 @@ Public Class projectTifdialog
                                     format = "JPEG"
                                 End If
 
-                                fNameType = System.IO.Path.GetDirectoryName(targetPath)
-                                ForShiftWorkspace = RWFactry.OpenFromFile(fNameType, 0)
+                                ImageFolder = System.IO.Path.GetDirectoryName(targetPath)
+                                ForShiftWorkspace = RWFactry.OpenFromFile(ImageFolder, 0)
 
                                 Dim LayerCulmCount As Integer = 0
                                 Dim LayerRowCount As Integer = 0
@@ -497,7 +497,7 @@ Public Class projectTifdialog
 
                                 '出力ファイル名と出力形式
                                 OutTiffName = "i25k" & h1
-                                Dim OutRastreNames As String = Nothing
+                                Dim WarpRasterName As String = Nothing
                                 Dim OutFormat As String = ""
                                 Dim OutExtension As String = ""
                                 OutExtension = System.IO.Path.GetExtension(TifName)
@@ -523,7 +523,7 @@ Public Class projectTifdialog
                                 ' Only TIFF input is rescaled and shifted. JPEG input is clipped
                                 ' and warped from the raster as opened.
                                 If format = "TIFF" Then
-                                    ShiftTIF(RasForShift, fNameType, h1, LayerRowCount, pResultShift)
+                                    ShiftTIF(RasForShift, ImageFolder, h1, LayerRowCount, pResultShift)
                                 End If
 
                                 Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
@@ -541,9 +541,9 @@ Public Class projectTifdialog
                                     Dim ClipResult As IGeoProcessorResult = Nothing
 
                                     If format = "JPEG" Then
-                                        ClipRasterJPG(RasForShift, fNameType, h1, ClipResult, b)
+                                        ClipRasterJPG(RasForShift, ImageFolder, h1, ClipResult, b)
                                     ElseIf format = "TIFF" Then
-                                        ClipRasterTIF(fNameType, h1, ClipResult, b, LayerRowCount, LayerCulmCount)
+                                        ClipRasterTIF(ImageFolder, h1, ClipResult, b, LayerRowCount, LayerCulmCount)
                                     End If
 
                                     ''//切り抜いたラスタをレイヤとして読み込む
@@ -618,13 +618,13 @@ Public Class projectTifdialog
                                 OutRasterPtColn.AddPoint(pSouthEastPoint_LatLon)
                                 OutRasterPtColn.AddPoint(pNorthEastPoint_LatLon)
 
-                                Dim RasterForShift As IRaster
+                                Dim RasterForWarp As IRaster
                                 ' The warp input must be in the same coordinate space as the
                                 ' source points. That means the clipped raster, or the shifted
                                 ' TIFF when there is no clipping, or the raster as opened for
                                 ' JPEG.
                                 If clipcheck = True Then
-                                    RasterForShift = pRasterLayer2.Raster
+                                    RasterForWarp = pRasterLayer2.Raster
                                 Else
 
                                     ''//TIFFの場合で且つ切り抜きを行わない場合の処理
@@ -634,10 +634,10 @@ Public Class projectTifdialog
                                         ForShiftDataset = ForShiftWorkspace.OpenRasterDataset(RasShiftName)
                                         RasterCreate_shift = ForShiftDataset.CreateDefaultRaster
                                         pRasterLayer3.CreateFromRaster(RasterCreate_shift)
-                                        RasterForShift = pRasterLayer3.Raster
+                                        RasterForWarp = pRasterLayer3.Raster
 
                                     Else
-                                        RasterForShift = pRasterLayer.Raster
+                                        RasterForWarp = pRasterLayer.Raster
                                     End If
 
                                 End If
@@ -647,13 +647,13 @@ Public Class projectTifdialog
                                 ' Reordering either list, or adding a point to only one of them,
                                 ' changes the first-order fit. Four pairs are more than the three
                                 ' an affine fit needs.
-                                pRasterGeoProc.Warp(RasterPtColn, OutRasterPtColn, esriGeoTransTypeEnum.esriGeoTransPolyOrder1, RasterForShift)
+                                pRasterGeoProc.Warp(RasterPtColn, OutRasterPtColn, esriGeoTransTypeEnum.esriGeoTransPolyOrder1, RasterForWarp)
 
                                 ' Rectify writes the warped raster as TIFF into the sheet's own
                                 ' folder. The same name is reopened below for DefineProjection,
                                 ' and the DVD path finds these files by the *_Warp.tif pattern.
-                                OutRastreNames = fNameType & "\" & h1 & "_Warp.tif"
-                                pRasterGeoProc.Rectify(OutRastreNames, "TIFF", RasterForShift)
+                                WarpRasterName = ImageFolder & "\" & h1 & "_Warp.tif"
+                                pRasterGeoProc.Rectify(WarpRasterName, "TIFF", RasterForWarp)
 
                                 pNorthWestPoint_Origin = New ESRI.ArcGIS.Geometry.Point
                                 pSouthWestPoint_Origin = New ESRI.ArcGIS.Geometry.Point
@@ -686,7 +686,7 @@ Public Class projectTifdialog
                                 g_pStepProg.StepValue = 2
                                 g_pStepProg.Step()
 
-                                CopyRasterFunc(OutTiffName, OutFormat, pResultDef, OutRastreNames, pResultCopy)
+                                CopyRasterFunc(OutTiffName, OutFormat, pResultDef, WarpRasterName, pResultCopy)
 
                                 ' On this path each sheet is loaded into the catalog right after
                                 ' its own copy.
@@ -876,7 +876,7 @@ Public Class projectTifdialog
     End Sub
 
 
-    Private Sub ShiftTIF(ByVal pNewRaster As IRaster2, ByVal pFolder As String, ByVal strSearchChar As String, ByVal RowCnt As Integer, ByRef pResultShift As IGeoProcessorResult)
+    Private Sub ShiftTIF(ByVal pNewRaster As IRaster2, ByVal pFolder As String, ByVal MeshIndex As String, ByVal RowCnt As Integer, ByRef pResultShift As IGeoProcessorResult)
         '' Purpose: TIFFデータ（i25k）の座標を調整する
 
         Dim pRasterProps As IRasterProps
@@ -899,29 +899,29 @@ Public Class projectTifdialog
         pExtent = pRasterProps.Extent
         Dim pCellSize As IPnt
         pCellSize = pRasterProps.MeanCellSize
-        Dim XPlus As Double = pCellSize.X
-        Dim YPlus As Double = pCellSize.Y
+        Dim CellSizeX As Double = pCellSize.X
+        Dim CellSizeY As Double = pCellSize.Y
 
         'X,Yそれぞれの値を調整する（逆数にする）
         pRescale.in_raster = pNewRaster
         ' Rescale takes a factor, so the reciprocal of the mean cell size makes one unit equal one
         ' cell. Example: a cell size of 0.25 gives a factor of 4.
-        pRescale.x_scale = 1 / XPlus
-        pRescale.y_scale = 1 / YPlus
-        pRescale.out_raster = pFolder & "\" & strSearchChar & "_CellSize.tif"
+        pRescale.x_scale = 1 / CellSizeX
+        pRescale.y_scale = 1 / CellSizeY
+        pRescale.out_raster = pFolder & "\" & MeshIndex & "_CellSize.tif"
         g_pStepProg.Step()
         pGeoProcessor.Execute(pRescale, Nothing)
 
         ' The second step reads the file the first step just wrote. Both names are built from
-        ' pFolder and strSearchChar, so they must change together. OverwriteOutput lets a repeated
+        ' pFolder and MeshIndex, so they must change together. OverwriteOutput lets a repeated
         ' run replace _CellSize.tif and _Shift.tif.
-        pShift.in_raster = pFolder & "\" & strSearchChar & "_CellSize.tif"
+        pShift.in_raster = pFolder & "\" & MeshIndex & "_CellSize.tif"
         pShift.x_value = 0
         ' Shifting by minus the row count moves the raster down by its height in cell units.
         ' Example: a raster covering Y 0 to 2000 ends up covering -2000 to 0. The CSV values used
         ' as Y are negated everywhere they feed the clip or the warp.
         pShift.y_value = (0 - RowCnt)
-        pShift.out_raster = pFolder & "\" & strSearchChar & "_Shift.tif"
+        pShift.out_raster = pFolder & "\" & MeshIndex & "_Shift.tif"
         g_pStepProg.Step()
         pResultShift = pGeoProcessor.Execute(pShift, Nothing)
 
@@ -929,18 +929,18 @@ Public Class projectTifdialog
     ''' <summary>
     ''' Clips the raster as opened. On failure the form closes and pResultClip stays Nothing.
     ''' </summary>
-    Private Sub ClipRasterJPG(ByRef pNewRaster As IRaster2, ByVal pFolder As String, ByVal strSearchChar As String, ByRef pResultClip As IGeoProcessorResult, ByVal LineName() As String)
+    Private Sub ClipRasterJPG(ByRef pNewRaster As IRaster2, ByVal pFolder As String, ByVal MeshIndex As String, ByRef pResultClip As IGeoProcessorResult, ByVal LineFields() As String)
 
 
         Dim pClipRaster As New ESRI.ArcGIS.DataManagementTools.Clip
 
         pClipRaster.in_raster = pNewRaster
-        pClipRaster.out_raster = pFolder & "\" & strSearchChar & "_Clip.tif"
+        pClipRaster.out_raster = pFolder & "\" & MeshIndex & "_Clip.tif"
         Dim CornerCol2(0 To 3) As String
-        Dim CornerPointX1 As Double = Double.Parse(LineName(45))
-        Dim CornerPointY1 As Double = Double.Parse(-LineName(46))
-        Dim CornerPointX2 As Double = Double.Parse(LineName(49))
-        Dim CornerPointY2 As Double = Double.Parse(-LineName(50))
+        Dim CornerPointX1 As Double = Double.Parse(LineFields(45))
+        Dim CornerPointY1 As Double = Double.Parse(-LineFields(46))
+        Dim CornerPointX2 As Double = Double.Parse(LineFields(49))
+        Dim CornerPointY2 As Double = Double.Parse(-LineFields(50))
         CornerCol2(0) = CornerPointX1.ToString
         CornerCol2(1) = CornerPointY2.ToString
         CornerCol2(2) = CornerPointX2.ToString
@@ -967,7 +967,7 @@ Public Class projectTifdialog
         End Try
     End Sub
 
-    Private Sub ClipRasterTIF(ByVal pFolder As String, ByVal strSearchChar As String, ByRef pResultClip As IGeoProcessorResult, ByVal LineName() As String, ByRef RowCnt As Integer, ByRef CulmCnt As Integer)
+    Private Sub ClipRasterTIF(ByVal pFolder As String, ByVal MeshIndex As String, ByRef pResultClip As IGeoProcessorResult, ByVal LineFields() As String, ByRef RowCnt As Integer, ByRef CulmCnt As Integer)
 
 
         Dim pClipRaster As New ESRI.ArcGIS.DataManagementTools.Clip
@@ -980,16 +980,16 @@ Public Class projectTifdialog
 
         ' This reads the _Shift.tif that ShiftTIF wrote under the same folder and key, so ShiftTIF
         ' must run before this for the same sheet.
-        pClipRaster.in_raster = pFolder & "\" & strSearchChar & "_Shift.tif"
-        pClipRaster.out_raster = pFolder & "\" & strSearchChar & "_Clip.tif"
+        pClipRaster.in_raster = pFolder & "\" & MeshIndex & "_Shift.tif"
+        pClipRaster.out_raster = pFolder & "\" & MeshIndex & "_Clip.tif"
 
 
         'クリップは南西、北東の２つのポイントでできる四角で行う
         Dim CornerCol2(0 To 3) As String
-        Dim CornerPointX1 As Double = Double.Parse(LineName(45))
-        Dim CornerPointY1 As Double = Double.Parse(-LineName(46))
-        Dim CornerPointX2 As Double = Double.Parse(LineName(49))
-        Dim CornerPointY2 As Double = Double.Parse(-LineName(50))
+        Dim CornerPointX1 As Double = Double.Parse(LineFields(45))
+        Dim CornerPointY1 As Double = Double.Parse(-LineFields(46))
+        Dim CornerPointX2 As Double = Double.Parse(LineFields(49))
+        Dim CornerPointY2 As Double = Double.Parse(-LineFields(50))
         CornerCol2(0) = CornerPointX1.ToString
         CornerCol2(1) = CornerPointY2.ToString
         CornerCol2(2) = CornerPointX2.ToString
@@ -1127,15 +1127,15 @@ Public Class projectTifdialog
 
             ' pResultDef must hold the DefineProjection result. Its ReturnValue path is split into
             ' folder and file so that the raster with the defined system becomes the copy input.
-            Dim folderFLG As String = System.IO.Path.GetDirectoryName(pResultDef.ReturnValue)
-            Dim fileFLG As String = System.IO.Path.GetFileName(pResultDef.ReturnValue)
+            Dim DefFolder As String = System.IO.Path.GetDirectoryName(pResultDef.ReturnValue)
+            Dim DefFile As String = System.IO.Path.GetFileName(pResultDef.ReturnValue)
             Dim pRWDef As IRasterWorkspace
             Dim pWsDef As IWorkspace
-            pRWDef = SetRasterWorkSpace(folderFLG)
+            pRWDef = SetRasterWorkSpace(DefFolder)
 
             pWsDef = pRWDef
             pRasterDataset = Nothing
-            pRasterDataset = pRWDef.OpenRasterDataset(fileFLG)
+            pRasterDataset = pRWDef.OpenRasterDataset(DefFile)
 
             pCopyRaster.in_raster = pRasterDataset
 
@@ -1239,7 +1239,7 @@ Public Class projectTifdialog
         Try
             Dim i As Integer
             Dim targetDirectory As String
-            Dim files2 As String
+            Dim FileExtension As String
 
             For i = 0 To uzippathes.Count - 1
 
@@ -1251,29 +1251,29 @@ Public Class projectTifdialog
                 For Each file In filedata
 
                     Dim info2 As New System.IO.FileInfo(file)
-                    files2 = info2.Extension.ToLower
+                    FileExtension = info2.Extension.ToLower
 
                     ' Extensions are lower-cased first, so .TIF and .Tif count as .tif. Images and
                     ' CSVs from all extracted folders go into one list each, and they are paired
                     ' later by folder.
-                    If files2 = ".tif" Or files2 = ".jpg" Then
+                    If FileExtension = ".tif" Or FileExtension = ".jpg" Then
                         RasterNames.Add(info2.FullName)
 
-                    ElseIf files2 = ".csv" Then
+                    ElseIf FileExtension = ".csv" Then
                         KanriNames.Add(info2.FullName)
 
                     End If
 
-                    If files2 = ".tfw" Or files2 = ".jgw" Then
-                        Dim PrePath As String
-                        PrePath = "out"
+                    If FileExtension = ".tfw" Or FileExtension = ".jgw" Then
+                        Dim Prefix As String
+                        Prefix = "out"
 
                         ' Prefixing with "out" means the world file no longer shares the image's
                         ' base name, so the raster opens without that georeferencing and keeps
                         ' image coordinates for the control-point warp. Example: abc.tfw becomes
                         ' outabc.tfw. wFlag records that at least one world file was found, and
                         ' the caller treats wFlag = 0 as the wrong product format.
-                        System.IO.File.Move(file, info2.DirectoryName & "\" & PrePath & info2.Name)
+                        System.IO.File.Move(file, info2.DirectoryName & "\" & Prefix & info2.Name)
                         'wFlagを立てる
                         wFlag = 1
                     End If
@@ -1292,28 +1292,28 @@ Public Class projectTifdialog
 
 
                 '隣り合うファイル名の図郭記号が同じなら重複として数える
-                Dim Checklist001 As New ArrayList
+                Dim SheetKeys As New ArrayList
                 Dim f As Integer
-                Dim listNumber As String = ""
+                Dim BaseName As String = ""
                 For f = 0 To RasterNames.Count - 1
 
-                    listNumber = System.IO.Path.GetFileNameWithoutExtension(RasterNames(f))
+                    BaseName = System.IO.Path.GetFileNameWithoutExtension(RasterNames(f))
                     ' Characters 13 to 18 of each image's base name are taken as its sheet key. A
                     ' base name shorter than 19 characters throws, and the outer Catch then ends
                     ' the method quietly with the lists filled so far.
-                    Checklist001.Add(listNumber.Substring(13, 6))
+                    SheetKeys.Add(BaseName.Substring(13, 6))
 
                 Next
-                Dim StrComp1, StrComp2 As String
+                Dim SheetKey1, SheetKey2 As String
                 Dim k As Integer
                 ' Only neighbouring entries are compared, so flag grows by one for each adjacent
                 ' pair with the same key in the order GetFiles returns them.
                 For k = 0 To RasterNames.Count - 2
 
-                    StrComp1 = Checklist001(k).ToString
-                    StrComp2 = Checklist001(k + 1).ToString
+                    SheetKey1 = SheetKeys(k).ToString
+                    SheetKey2 = SheetKeys(k + 1).ToString
 
-                    If StrComp1 = StrComp2 Then
+                    If SheetKey1 = SheetKey2 Then
 
                         flag = flag + 1
 
@@ -1708,14 +1708,14 @@ Public Class projectTifdialog
                         g_pStepProg.Step()
 
                         'ファイル名を取得
-                        Dim fNameType As String
+                        Dim ImageFolder As String
                         Dim RasForShift As IRaster2
                         Dim RasterCreate_shift As IRaster2
 
                         '//RasterName の中身はフルパス
                         Dim TifName As String = System.IO.Path.GetFileName(targetPath)
 
-                        fNameType = Nothing
+                        ImageFolder = Nothing
 
                         Dim RWFactry As New RasterWorkspaceFactory
                         Dim ForShiftWorkspace As IRasterWorkspace
@@ -1723,8 +1723,8 @@ Public Class projectTifdialog
 
                         RasForShift = Nothing
 
-                        fNameType = System.IO.Path.GetDirectoryName(targetPath)
-                        ForShiftWorkspace = RWFactry.OpenFromFile(fNameType, 0)
+                        ImageFolder = System.IO.Path.GetDirectoryName(targetPath)
+                        ForShiftWorkspace = RWFactry.OpenFromFile(ImageFolder, 0)
 
                         Dim LayerCulmCount As Integer = 0
                         Dim LayerRowCount As Integer = 0
@@ -1757,7 +1757,7 @@ Public Class projectTifdialog
 
                         If format = "TIFF" Then
                             g_pStepProg.Step()
-                            ShiftTIF(RasForShift, fNameType, inputMeshIndex, LayerRowCount, pResultShift)
+                            ShiftTIF(RasForShift, ImageFolder, inputMeshIndex, LayerRowCount, pResultShift)
                         End If
 
                         Dim pNorthWestPoint_Origin As IPoint = New ESRI.ArcGIS.Geometry.Point
@@ -1777,9 +1777,9 @@ Public Class projectTifdialog
                             If format = "JPEG" Then
 
                                 'clip要素（１行ごとに分割）
-                                ClipRasterJPG(RasForShift, fNameType, inputMeshIndex, ClipResult, Data)
+                                ClipRasterJPG(RasForShift, ImageFolder, inputMeshIndex, ClipResult, Data)
                             ElseIf format = "TIFF" Then
-                                ClipRasterTIF(fNameType, inputMeshIndex, ClipResult, Data, LayerRowCount, LayerCulmCount)
+                                ClipRasterTIF(ImageFolder, inputMeshIndex, ClipResult, Data, LayerRowCount, LayerCulmCount)
                             End If
 
                             ' 切り抜きに失敗した (メッセージを出し、フォームを閉じた) ときは、管理ファイルを閉じて終わる。
@@ -1856,9 +1856,9 @@ Public Class projectTifdialog
                         OutRasterPtColn.AddPoint(pSouthEastPoint_LatLon)
                         OutRasterPtColn.AddPoint(pNorthEastPoint_LatLon)
 
-                        Dim RasterForShift As IRaster
+                        Dim RasterForWarp As IRaster
                         If clipcheck = True Then
-                            RasterForShift = pRasterLayer2.Raster
+                            RasterForWarp = pRasterLayer2.Raster
                         Else
                             ''//TIFFの場合で且つ切り抜きを行わない場合の処理
                             If format = "TIFF" Then
@@ -1867,21 +1867,21 @@ Public Class projectTifdialog
                                 ForShiftDataset = ForShiftWorkspace.OpenRasterDataset(RasShiftName)
                                 RasterCreate_shift = ForShiftDataset.CreateDefaultRaster
                                 pRasterLayer3.CreateFromRaster(RasterCreate_shift)
-                                RasterForShift = pRasterLayer3.Raster
+                                RasterForWarp = pRasterLayer3.Raster
 
                             Else
-                                RasterForShift = pRasterLayer.Raster
+                                RasterForWarp = pRasterLayer.Raster
                             End If
 
                         End If
 
                         ' The same pairing rule applies here. Source and target points must be
                         ' added in matching order.
-                        pRasterGeoProc.Warp(RasterPtColn, OutRasterPtColn, esriGeoTransTypeEnum.esriGeoTransPolyOrder1, RasterForShift)
+                        pRasterGeoProc.Warp(RasterPtColn, OutRasterPtColn, esriGeoTransTypeEnum.esriGeoTransPolyOrder1, RasterForWarp)
 
-                        InputPath = fNameType & "\" & inputMeshIndex & "_Warp.tif"
+                        InputPath = ImageFolder & "\" & inputMeshIndex & "_Warp.tif"
 
-                        pRasterGeoProc.Rectify(InputPath, "TIFF", RasterForShift)
+                        pRasterGeoProc.Rectify(InputPath, "TIFF", RasterForWarp)
 
                         RWFactry = Nothing
                         ForShiftWorkspace = Nothing
@@ -2382,7 +2382,7 @@ Public Class projectTifdialog
 
         Try
             Dim targetDirectory As String
-            Dim files2 As String
+            Dim FileExtension As String
 
             targetDirectory = uzippathes.Item(0)
 
@@ -2392,20 +2392,20 @@ Public Class projectTifdialog
             For Each file In filedata
 
                 Dim info2 As New System.IO.FileInfo(file)
-                files2 = info2.Extension.ToLower
+                FileExtension = info2.Extension.ToLower
 
-                If files2 = ".tif" Or files2 = ".jpg" Then
+                If FileExtension = ".tif" Or FileExtension = ".jpg" Then
                     RasterNames.Add(info2.FullName)
                 End If
 
-                If files2 = ".tfw" Or files2 = ".jgw" Then
-                    Dim PrePath As String
-                    PrePath = "out"
+                If FileExtension = ".tfw" Or FileExtension = ".jgw" Then
+                    Dim Prefix As String
+                    Prefix = "out"
 
                     ' This is the same renaming as in DivideFiles, so the DVD images also open
                     ' without their world files. Running it again on the same folder only renames
                     ' files that do not yet carry the prefix under their own name.
-                    System.IO.File.Move(file, info2.DirectoryName & "\" & PrePath & info2.Name)
+                    System.IO.File.Move(file, info2.DirectoryName & "\" & Prefix & info2.Name)
                 End If
 
             Next
