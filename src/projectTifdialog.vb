@@ -1512,7 +1512,7 @@ Public Class projectTifdialog
         Dim Data() As String
         Dim GetLine As String
         Dim InputPath As String = Nothing
-        Dim FileName2 As String
+        Dim PreviousMeshIndex As String
         Dim checkformat As String
         Dim format As String
         Dim inputMeshIndex As String
@@ -1580,19 +1580,19 @@ Public Class projectTifdialog
         Dim UnzipPath As String
         UnzipPath = Environ("temp")
         Dim uzippathes As New ArrayList
-        Dim p1 As ArrayList
-        p1 = New ArrayList
+        Dim MeshIndexes As ArrayList
+        MeshIndexes = New ArrayList
         Dim ZipPathList As New ArrayList
 
         '図郭記号からZIPファイルへの変換作業
         Dim i As Integer
         For i = 0 To OutIndex.Items.Count - 1
-            Dim NumArray As Object = OutIndex.Items.Item(i)
+            Dim IndexItem As Object = OutIndex.Items.Item(i)
             ' The first six characters of the list text "<id> (<name>)" are taken as the sheet id,
             ' and the archive is expected at <InputData>\DATA\<id>.zip.
-            p1.Add(NumArray.Substring(0, 6))
+            MeshIndexes.Add(IndexItem.Substring(0, 6))
 
-            ZipPathList.Add(Me.InputData.Text & "\" & "DATA" & "\" & p1.Item(i) & ".zip")
+            ZipPathList.Add(Me.InputData.Text & "\" & "DATA" & "\" & MeshIndexes.Item(i) & ".zip")
         Next
 
 
@@ -1609,7 +1609,7 @@ Public Class projectTifdialog
 
         Dim pRasterCatalogs2 As IRasterCatalog = Nothing
         Dim DirFileName As String = ""
-        FileName2 = ""
+        PreviousMeshIndex = ""
 
         Dim pRasterLayer, pRasterLayer2 As IRasterLayer
         pRasterLayer = New RasterLayer
@@ -1618,7 +1618,7 @@ Public Class projectTifdialog
         Dim KanriOut As String = Me.InputData.Text & "\" & KanriFile
 
         '解凍先のフォルダ
-        Dim ExfileName As String = uzippathes.Item(0)
+        Dim ExtractFolder As String = uzippathes.Item(0)
 
         '//パス名を取得する
         Dim listResult As New List(Of String)
@@ -1635,13 +1635,13 @@ Public Class projectTifdialog
         Dim m1 As Integer
 
         '図郭記号順には並び替えず、管理ファイルの順にラスタと図郭記号を合わせる
-        Dim Folda As ArrayList = New ArrayList
-        Dim strlength_s As String
+        Dim Folders As ArrayList = New ArrayList
+        Dim FolderPath As String
         ' Each top-level subfolder of the extraction folder is handled later as one unit for
         ' projection, copying and catalog loading.
-        For Each strlength_s In System.IO.Directory.GetDirectories(ExfileName)
-            Folda.Add(strlength_s)
-        Next strlength_s
+        For Each FolderPath In System.IO.Directory.GetDirectories(ExtractFolder)
+            Folders.Add(FolderPath)
+        Next FolderPath
 
 
         m1 = 1
@@ -1668,9 +1668,9 @@ Public Class projectTifdialog
                 ResId = CType(Data(0), Long)
                 inputMeshIndex = CStr(ResId)
 
-                ' FileName2 holds the id of the previous data row once its rasters were compared.
-                ' A row that repeats that id ends reading of the management file.
-                If FileName2 = inputMeshIndex Then
+                ' PreviousMeshIndex holds the id of the previous data row once its rasters were
+                ' compared. A row that repeats that id ends reading of the management file.
+                If PreviousMeshIndex = inputMeshIndex Then
                     Exit Do
                 End If
 
@@ -1898,7 +1898,7 @@ Public Class projectTifdialog
 
                     End If
 
-                    FileName2 = inputMeshIndex
+                    PreviousMeshIndex = inputMeshIndex
 
                 Next
 
@@ -1912,7 +1912,7 @@ Public Class projectTifdialog
         FileClose(1)
 
 
-        FileName2 = ""
+        PreviousMeshIndex = ""
         checkformat = ""
         checkformat = System.IO.Path.GetExtension(listResult(0))
         If (Strings.Right(Trim(OutputWS2.Text), 3) = "gdb") Or (Strings.Right(Trim(OutputWS2.Text), 3) = "mdb") Then
@@ -1953,14 +1953,14 @@ Public Class projectTifdialog
         ''ツリーへの追加
         pGeoProcessor.AddOutputsToMap = False
 
-        Dim pcp As Integer
+        Dim FolderIndex As Integer
 
-        Dim New2Tif As String
-        Dim Tiff_N2 As String
+        Dim WarpFolder As String
+        Dim WarpFile As String
 
-        For pcp = 0 To Folda.Count - 1
+        For FolderIndex = 0 To Folders.Count - 1
 
-            New2Tif = Folda(pcp)
+            WarpFolder = Folders(FolderIndex)
 
             Dim pResultDef2 As IGeoProcessorResult = Nothing
 
@@ -1970,21 +1970,21 @@ Public Class projectTifdialog
             g_pStepProg.Step()
 
             '座標系定義
-            Dim fList2 As String()
+            Dim WarpFiles As String()
             ' The projection is defined in place on every *_Warp.tif in this folder. A failure
             ' stops all remaining folders.
-            fList2 = System.IO.Directory.GetFiles(New2Tif, "*_Warp.tif")
+            WarpFiles = System.IO.Directory.GetFiles(WarpFolder, "*_Warp.tif")
 
-            For i = 0 To fList2.Length - 1
+            For i = 0 To WarpFiles.Length - 1
 
                 Try
 
-                    Tiff_N2 = fList2(i)
+                    WarpFile = WarpFiles(i)
 
 
                     Dim pDefProj As New ESRI.ArcGIS.DataManagementTools.DefineProjection
 
-                    pDefProj.in_dataset = Tiff_N2
+                    pDefProj.in_dataset = WarpFile
                     pDefProj.coor_system = "104020"
                     pResultDef2 = pGeoProcessor.Execute(pDefProj, Nothing)
 
@@ -2009,14 +2009,14 @@ Public Class projectTifdialog
             g_pStepProg.Message = "ファイルに保存しています・・・"
             g_pStepProg.Step()
 
-            CopyRasterFuncDVD(OutFormat, InputPath, fList2)
+            CopyRasterFuncDVD(OutFormat, InputPath, WarpFiles)
 
-            fList2 = Nothing
-            Tiff_N2 = Nothing
+            WarpFiles = Nothing
+            WarpFile = Nothing
 
 
             ' LoadRasterFuncDVD はワークスペースのラスタをすべて読み込むので、最後のフォルダの後に 1 度だけ呼ぶ。
-            If rcatalogcheck = True And pcp = Folda.Count - 1 Then
+            If rcatalogcheck = True And FolderIndex = Folders.Count - 1 Then
                 'プログレスバーの表示を変更
                 g_pProgDlg2.Description = ""
                 g_pStepProg.Message = " ラスター カタログに追加しています・・・"
@@ -2594,28 +2594,28 @@ Public Class projectTifdialog
         ' The workspace environment decides where ListRasters looks.
         pGeoProcessor.SetEnvironmentValue("workspace", OutputWS2.Text)
 
-        Dim pFile As IGpEnumList
+        Dim pRasterList As IGpEnumList
         ' An empty wildcard and type return every raster in the workspace, not only those copied
         ' from the current folder. Each one is loaded into the catalog, and one that fails is
         ' skipped. An empty string from Next ends the loop.
-        pFile = pGeoProcessor.ListRasters("", "")
+        pRasterList = pGeoProcessor.ListRasters("", "")
 
-        Dim lastealt As String
-        lastealt = pFile.Next
-        Do Until lastealt = ""
+        Dim RasterName As String
+        RasterName = pRasterList.Next
+        Do Until RasterName = ""
             Try
 
                 Dim pRastoGDB As New RasterToGeodatabase()
                 Dim CatalogPath As String
                 CatalogPath = OutputWS2.Text & "\" & Me.CatalogFileName
-                pRastoGDB.Input_Rasters = OutputWS2.Text & "\" & lastealt
+                pRastoGDB.Input_Rasters = OutputWS2.Text & "\" & RasterName
 
                 pRastoGDB.Output_Geodatabase = CatalogPath
                 pGeoProcessor.Execute(pRastoGDB, Nothing)
 
-                lastealt = pFile.Next
+                RasterName = pRasterList.Next
             Catch ex As Exception
-                lastealt = pFile.Next
+                RasterName = pRasterList.Next
             End Try
 
         Loop
