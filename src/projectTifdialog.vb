@@ -249,7 +249,7 @@ Public Class projectTifdialog
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
 
         OKButton2.Enabled = False
-        Dim checkError As Integer = "0"
+        Dim checkError As Integer = 0
         checkError = confirm(checkError)
 
         If checkError = 1 Then
@@ -363,8 +363,6 @@ Public Class projectTifdialog
             Exit Sub
         End If
 
-        Dim pRasterCatalogs2 As IRasterCatalog = Nothing
-        Dim DirFileName As String = ""
 
         Dim i As Integer
 
@@ -783,7 +781,6 @@ Public Class projectTifdialog
         Dim pWorkspaceFactory As IWorkspaceFactory
         pWorkspaceFactory = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
 
-        Dim Rastname As String = CatalogFileName
         Dim pSpatialRefFact As SpatialReferenceEnvironment
         pSpatialRefFact = New SpatialReferenceEnvironment
 
@@ -863,7 +860,7 @@ Public Class projectTifdialog
         Try
             ' "Shape" and "Raster" must equal the names given to fields 1 and 2 above. On failure
             ' OutputWS is cleared and the method returns without raising.
-            pRasCat = pRWEx.CreateRasterCatalog(Rastname, pFields, "Shape", "Raster", "defaults")
+            pRasCat = pRWEx.CreateRasterCatalog(CatalogFileName, pFields, "Shape", "Raster", "defaults")
         Catch ex As Exception
             MsgBox(ex.Message + "。" + "ラスター カタログの作成に失敗しました。", MsgBoxStyle.Critical)
             OutputWS.Text = ""
@@ -893,7 +890,7 @@ Public Class projectTifdialog
         ''ツリーへの追加
         pGeoProcessor.AddOutputsToMap = False
 
-        pRasterProps = TryCast(pNewRaster, IRasterProps)
+        pRasterProps = pNewRaster
 
         '//セル数を基に比率計算
         pExtent = pRasterProps.Extent
@@ -1025,7 +1022,6 @@ Public Class projectTifdialog
             Dim pCalculateStat As New ESRI.ArcGIS.DataManagementTools.CalculateStatistics
 
 
-            Dim RDsName As String
             If checkFormat = "TIFF" Then
                 Dim pRWAs As IRasterWorkspace
                 Dim pWsAs As IWorkspace
@@ -1052,8 +1048,7 @@ Public Class projectTifdialog
                             pRasterDataset = pRWAs.OpenRasterDataset(OutTiffName & "_" & i.ToString & ".tif")
 
                         Catch ex As Exception
-                            RDsName = OutTiffName + "_" + i.ToString
-                            OutTiffName = RDsName
+                            OutTiffName = OutTiffName + "_" + i.ToString
                             Exit For
                         End Try
                     Next
@@ -1082,8 +1077,7 @@ Public Class projectTifdialog
                             pRasterDataset = pRWAs.OpenRasterDataset(OutTiffName & "_" & i.ToString & ".jpg")
 
                         Catch ex As Exception
-                            RDsName = OutTiffName + "_" + i.ToString
-                            OutTiffName = RDsName
+                            OutTiffName = OutTiffName + "_" + i.ToString
                             Exit For
                         End Try
                     Next
@@ -1113,8 +1107,7 @@ Public Class projectTifdialog
                             pRasterDataset = pRWEx.OpenRasterDataset(OutTiffName & "_" & i.ToString)
 
                         Catch ex As Exception
-                            RDsName = OutTiffName + "_" + i.ToString
-                            OutTiffName = RDsName
+                            OutTiffName = OutTiffName + "_" + i.ToString
                             Exit For
                         End Try
                     Next
@@ -1350,7 +1343,6 @@ Public Class projectTifdialog
 
             Dim path As String = Item.Text
 
-            Dim uzipPath As String
             ' There is one folder per list entry, unzip0, unzip1 and so on, in ListViewzip order.
             ' uzippathes receives each path even if its extraction later fails.
             GettargetDirectory = targetDirectory & "\Denshichizu\" & "unzip" & s
@@ -1607,8 +1599,6 @@ Public Class projectTifdialog
             Exit Sub
         End If
 
-        Dim pRasterCatalogs2 As IRasterCatalog = Nothing
-        Dim DirFileName As String = ""
         PreviousMeshIndex = ""
 
         Dim pRasterLayer, pRasterLayer2 As IRasterLayer
@@ -2051,7 +2041,7 @@ Public Class projectTifdialog
 
 
             If SelectCount = 1 Then
-                Dim Index_No As String = CType(InIndex.SelectedItem, String)
+                Dim Index_No As String = InIndex.SelectedItem
                 OutIndex.Items.Add(Index_No)
                 OutIndex.Items.Item(s) = Index_No
                 InIndex.Items.Remove(Index_No)
@@ -2108,7 +2098,7 @@ Public Class projectTifdialog
         While j < OutIndex.Items.Count
             If OutIndex.SelectedItems.Count = 1 Then
 
-                Dim Index_No As String = CType(OutIndex.SelectedItem, String)
+                Dim Index_No As String = OutIndex.SelectedItem
                 InIndex.Items.Add(Index_No)
                 OutIndex.Items.Remove(Index_No)
                 s = s + 1
@@ -2455,13 +2445,9 @@ Public Class projectTifdialog
                 Dim filePrefix As String = OutFileName.Substring(0, 6)
                 OutTiffName = "i25k" + filePrefix
 
-                Dim lstr As String
-
                 pCopyRaster.in_raster = Rasters(m)
                 pCopyRaster.transform = "Transform"
-                lstr = System.IO.Path.GetFileName(Rasters(m))
 
-                Dim RDsName As String
                 If checkFormat = "TIFF" Then
                     Dim pRWAs As IRasterWorkspace
 
@@ -2483,8 +2469,7 @@ Public Class projectTifdialog
                                 pRasterDataset = pRWAs.OpenRasterDataset(OutTiffName & "_" & i.ToString & ".tif")
 
                             Catch ex As Exception
-                                RDsName = OutTiffName + "_" + i.ToString
-                                OutTiffName = RDsName
+                                OutTiffName = OutTiffName + "_" + i.ToString
                                 Exit For
                             End Try
                         Next
@@ -2515,8 +2500,7 @@ Public Class projectTifdialog
                                 pRasterDataset = pRWAs.OpenRasterDataset(OutTiffName & "_" & i.ToString & ".jpg")
 
                             Catch ex As Exception
-                                RDsName = OutTiffName + "_" + i.ToString
-                                OutTiffName = RDsName
+                                OutTiffName = OutTiffName + "_" + i.ToString
                                 Exit For
                             End Try
                         Next
@@ -2546,8 +2530,7 @@ Public Class projectTifdialog
                                 pRasterDataset = pRWEx.OpenRasterDataset(OutTiffName & "_" & i.ToString)
 
                             Catch ex As Exception
-                                RDsName = OutTiffName + "_" + i.ToString
-                                OutTiffName = RDsName
+                                OutTiffName = OutTiffName + "_" + i.ToString
                                 Exit For
                             End Try
                         Next
